@@ -1,0 +1,67 @@
+''' <summary>
+''' Label column. It reports Click, DoubleClick and MouseWheel with the row index.
+''' </summary>
+Public Class CCtlAryLabel
+    Inherits CCtlAry
+
+    Public Overrides Sub AddRow(ByVal iLineMargin As Integer, Optional ByVal wi_oSrc As System.Windows.Forms.Control = Nothing)
+        Dim oNew As CLabel
+        Dim oFrm As System.Windows.Forms.Form
+        Dim iIndex As Integer = p_oCol.Count
+        Dim oSrc As CLabel = wi_oSrc
+        Dim Top As Integer = 0
+        If IsNothing(oSrc) Then
+            ' Clones the previous row and places it iLineMargin lower. On an empty array this
+            ' lookup throws.
+            oSrc = Me(iIndex - 1)
+            Top = oSrc.Top + iLineMargin
+        Else
+            Top = oSrc.Top
+        End If
+
+        oNew = oSrc.Clone
+
+        oNew.Top = Top
+        oNew.Name = oSrc.sBaseName & "_" & Format(iIndex, "00")
+        ' Clones start hidden, and the caller shows them through Visible.
+        oNew.Visible = False
+        If Not IsNothing(oParent) Then
+            oParent.Controls.Add(oNew)
+        Else
+            oFrm = wi_oSrc.FindForm
+            oFrm.Controls.Add(oNew)
+        End If
+
+        AddHandler oNew.Click, AddressOf evthdl_AryClick
+        AddHandler oNew.DoubleClick, AddressOf evthdl_AryDoubleClick
+        AddHandler oNew.MouseWheel, AddressOf evthdl_AryMouseWheel
+        p_oCol.Add(oNew)
+
+    End Sub
+
+    Public Sub Make(ByVal oSrc As CLabel, _
+                    ByVal iRows As Integer, _
+                    ByVal iLineMargin As Integer)
+
+        Dim oFrm As System.Windows.Forms.Form = oSrc.FindForm
+
+        p_sBaseName = oSrc.Name
+        oParent = oSrc.Parent
+
+        ' Row 0 keeps the source's own Top, and later rows chain from it.
+        AddRow(iLineMargin, oSrc)
+        For idx As Integer = 1 To iRows - 1
+            AddRow(iLineMargin)
+        Next
+        oFrm.Controls.Remove(oSrc)
+        oSrc = Nothing
+
+    End Sub
+
+    Default Public Shadows ReadOnly Property Item(ByVal iIndex As Integer) As CLabel
+        Get
+            Return p_oCol.Item(iIndex)
+        End Get
+    End Property
+
+End Class

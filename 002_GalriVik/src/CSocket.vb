@@ -1,0 +1,295 @@
+#Region "Imports"
+Imports System.Runtime.Serialization.Formatters.Binary
+Imports System.IO
+#End Region
+
+Public Class CSocket
+    Protected Const pC_iListenQueue As Integer = 100
+    Protected Const pC_iBuffSize As Integer = 1024 * 10
+
+    Protected p_oSocket As System.Net.Sockets.Socket
+    Protected p_oBuff() As Byte
+    Protected p_oReceiveCallBack As del_getObjCallBack
+
+    Public Sub New()
+        '通常利用のものがきた
+        oSocket = New System.Net.Sockets.Socket( _
+                        System.Net.Sockets.AddressFamily.InterNetwork, _
+                        System.Net.Sockets.SocketType.Stream, _
+                        System.Net.Sockets.ProtocolType.Tcp)
+
+        oSocket.ReceiveBufferSize = pC_iBuffSize
+        oSocket.SendBufferSize = pC_iBuffSize
+    End Sub
+
+    Public Sub New(ByVal oSrc As System.Net.Sockets.Socket)
+        oSocket = oSrc
+    End Sub
+
+    '***********************************
+    ' リッスンをかける
+    '***********************************
+    Public Sub Listen(ByVal wiPort As Integer)
+        Dim oHostEntry As System.Net.IPHostEntry
+        Dim oEndPoint As System.Net.EndPoint
+
+        oHostEntry = System.Net.Dns.GetHostEntry("localhost")
+        oEndPoint = New System.Net.IPEndPoint(oHostEntry.AddressList(0), wiPort)
+        oSocket.Bind(oEndPoint)
+        oSocket.Listen(pC_iListenQueue)
+    End Sub
+
+    '************************************
+    '＊ソケットを受け付ける
+    '************************************
+    Public Function Accept() As CSocket
+        Dim oSocket As System.Net.Sockets.Socket
+
+        oSocket = Me.oSocket.Accept()
+
+        Return New CSocket(oSocket)
+    End Function
+
+    '***************************
+    ' データを受信する
+    '***************************
+    Public Function getData() As MemoryStream
+        Dim iRet As Integer
+        Dim oBin() As Byte
+        Dim oRet As New MemoryStream
+        Dim oCpr As Compression.GZipStream
+
+        ReDim oBin(pC_iBuffSize)
+        iRet = 0
+
+        '生データ受信
+        iRet = oSocket.Receive(oBin, oBin.Length, Net.Sockets.SocketFlags.None)
+        oRet.Write(oBin, 0, iRet)
+        While oSocket.Available > 0
+            iRet = oSocket.Receive(oBin, oBin.Length, Net.Sockets.SocketFlags.None)
+            oRet.Write(oBin, 0, iRet)
+        End While
+
+
+        '解凍
+        oRet.Position = 0
+        Dim oDecpr As New MemoryStream
+        oCpr = New Compression.GZipStream(oRet, Compression.CompressionMode.Decompress)
+        ReDim oBin(pC_iBuffSize)
+
+        'Read メソッドで解凍データを復元します. Read メソッドは, 0 を返すまで繰り返し呼びます
+        While True
+            iRet = oCpr.Read(oBin, 0, oBin.Length)
+            If iRet = 0 Then Exit While
+            oDecpr.Write(oBin, 0, iRet)
+        End While
+
+        oCpr.Close()
+        oRet.Close()
+        oCpr.Dispose()
+        oRet.Dispose()
+
+        oDecpr.Position = 0
+
+        Return oDecpr
+    End Function
+
+    Public Function getObjData() As CNetBaseCls
+        Dim oStream As MemoryStream
+        Dim oFormatter As BinaryFormatter
+        Dim oRet As Object
+
+        oStream = getData()
+
+        'デシリアライズ(バイナリ->オブジェクト)
+        oFormatter = New BinaryFormatter
+        oRet = oFormatter.Deserialize(oStream)
+        oStream.Close()
+        oStream.Dispose()
+
+        Return DirectCast(oRet, CNetBaseCls)
+    End Function
+
+    '************************************
+    '*＊接続する
+    '************************************
+    Public Sub connect(ByVal wsHost As String, ByVal wiPort As Integer)
+
+        Dim oHostEntry As System.Net.IPHostEntry
+        Dim oEndPoint As System.Net.EndPoint
+
+        oHostEntry = System.Net.Dns.GetHostEntry(wsHost)
+        oEndPoint = New System.Net.IPEndPoint(oHostEntry.AddressList(0), wiPort)
+
+        oSocket.Connect(oEndPoint)
+    End Sub
+
+    '************************************
+    '＊データを送信する
+    '************************************
+    Public Sub sendData(ByVal woSndObj As Object)
+        Dim oBuff() As Byte
+        Dim oMemStr As MemoryStream
+        Dim oCpr As Compression.GZipStream
+        Dim oFormatter As BinaryFormatter
+        Dim iRet As Integer
+
+        'はじめにシリアライズしておく
+        ReDim oBuff(pC_iBuffSize)
+        oFormatter = New BinaryFormatter()
+        oMemStr = New MemoryStream
+        oFormatter.Serialize(oMemStr, woSndObj)
+
+        '次に圧縮
+        iRet = 0
+        Dim oComprStr As New MemoryStream
+        oCpr = New Compression.GZipStream(oComprStr, Compression.CompressionMode.Compress, True)
+        oMemStr.Position = 0
+        While True
+            iRet = oMemStr.Read(oBuff, 0, oBuff.Length)
+            If iRet = 0 Then Exit While '読み込みバイトデータがなくなったら抜ける
+            oCpr.Write(oBuff, 0, iRet)
+        End While
+        oMemStr.Close()
+        oCpr.Close()
+        oComprStr.Position = 0
+
+        '最後に送信
+        While True
+            iRet = oComprStr.Read(oBuff, 0, oBuff.Length)
+            If iRet = 0 Then Exit While '読み込みバイトデータがなくなったら抜ける
+            oSocket.Send(oBuff, iRet, Net.Sockets.SocketFlags.None)
+        End While
+
+        oComprStr.Close()
+        oCpr.Dispose()
+        oComprStr.Dispose()
+        oMemStr.Dispose()
+    End Sub
+
+    '************************************
+    '* ソケットを閉じる
+    '************************************
+    Public Sub Close()
+        oSocket.Close()
+    End Sub
+
+    '*************************************
+    '* 接続相手の情報を取得する
+    '*************************************
+    Public Function RemoteEndPoint() As System.Net.EndPoint
+        Return oSocket.RemoteEndPoint
+    End Function
+
+#Region "オブジェクトの受信"
+    Public Delegate Sub del_getObjCallBack(ByVal oSock As CSocket, ByVal oObj As Object)
+
+    Public Property oSocket() As System.Net.Sockets.Socket
+        Get
+            Return p_oSocket
+        End Get
+        Set(ByVal Value As System.Net.Sockets.Socket)
+            p_oSocket = Value
+        End Set
+    End Property
+
+    Public Property oBuff() As Byte()
+        Get
+            Return p_oBuff
+        End Get
+        Set(ByVal Value As Byte())
+            p_oBuff = Value
+        End Set
+    End Property
+
+    Public Sub BeginReceive(ByVal oCallBack As del_getObjCallBack)
+        Dim oBuff(pC_iBuffSize) As Byte
+
+        '受信用バッファを設定する
+        Me.oBuff = oBuff
+        oReceiveCallBack = oCallBack
+
+        'データを受信する
+        oSocket.BeginReceive( _
+                  Me.oBuff, _
+                  0, _
+                  Me.oBuff.Length, _
+                  Net.Sockets.SocketFlags.None, _
+                  AddressOf ReadCallback, _
+                  Me)
+
+    End Sub
+
+    Public Sub ReadCallback(ByVal ar As System.IAsyncResult)
+        Dim oSock As CSocket = CType(ar.AsyncState, CSocket)
+        Dim bytesRead As Integer = 0
+        Dim oMemStr As MemoryStream
+        Dim oComprStr As MemoryStream
+        Dim oCpr As Compression.GZipStream
+        Dim oFormatter As BinaryFormatter
+        Dim oRet As Object
+        Dim sErr As String
+
+        Try
+            bytesRead = oSock.oSocket.EndReceive(ar)
+        Catch ex As Exception
+            sErr = "ソケットが閉じられました"
+            CMsg.Errors(sErr)
+            Exit Sub
+        End Try
+
+        'サーバーソケットが閉じられている場合（強制的に接続を解除した場合などに発生）
+        'または、接続している側から切断された場合0がかえってくる
+        If bytesRead = 0 Then
+            sErr = "ソケットが切断されました"
+            CMsg.Errors(sErr)
+            oSock.Close()
+            Exit Sub
+        End If
+
+        'データを追加
+        oMemStr = New MemoryStream()
+        oMemStr.Write(oSock.oBuff, 0, bytesRead)
+
+        'データを全部取得する
+        While oSock.oSocket.Available > 0
+            bytesRead = oSock.oSocket.Receive(oSock.oBuff, oSock.oBuff.Length, Net.Sockets.SocketFlags.None)
+            oMemStr.Write(oSock.oBuff, 0, bytesRead)
+        End While
+        oMemStr.Position = 0
+
+        '解凍
+        oComprStr = New MemoryStream()
+        oCpr = New Compression.GZipStream(oMemStr, Compression.CompressionMode.Decompress)
+        ReDim oSock.oBuff(pC_iBuffSize)
+        'Read メソッドで解凍データを復元します. Read メソッドは, 0 を返すまで繰り返し呼びます
+        While True
+            bytesRead = oCpr.Read(oSock.oBuff, 0, oSock.oBuff.Length)
+            If bytesRead = 0 Then Exit While
+            oComprStr.Write(oSock.oBuff, 0, bytesRead)
+        End While
+        oCpr.Close()
+        oMemStr.Close()
+        oCpr.Dispose()
+        oMemStr.Dispose()
+
+        '最後にデシリアライズ
+        oComprStr.Position = 0
+        oFormatter = New BinaryFormatter
+        oRet = oFormatter.Deserialize(oComprStr)
+        oComprStr.Close()
+        oComprStr.Dispose()
+
+        oSock.oReceiveCallBack.Invoke(oSock, oRet)
+    End Sub
+
+    Protected Property oReceiveCallBack() As del_getObjCallBack
+        Get
+            Return p_oReceiveCallBack
+        End Get
+        Set(ByVal Value As del_getObjCallBack)
+            p_oReceiveCallBack = Value
+        End Set
+    End Property
+#End Region
+End Class
