@@ -160,7 +160,7 @@ Partial Class frmKSMSE010
         Me.CLabel1.bSortable = False
         Me.CLabel1.Dock = System.Windows.Forms.DockStyle.Fill
         Me.CLabel1.eSortOrder = GalriVik.CLabel.enum_SortOrder.none
-        Me.CLabel1.eType = GalriVik.enum_CBaseCtl_StrType.NONE
+        Me.CLabel1.eType = GalriVik.enum_CBaseCtl_StrType.All
         Me.CLabel1.ImageAlign = System.Drawing.ContentAlignment.MiddleRight
         Me.CLabel1.Location = New System.Drawing.Point(3, 0)
         Me.CLabel1.Name = "CLabel1"
@@ -188,7 +188,7 @@ Partial Class frmKSMSE010
         Me.cmbHSyozokuCD.AutoCompleteSource = System.Windows.Forms.AutoCompleteSource.ListItems
         Me.cmbHSyozokuCD.Dock = System.Windows.Forms.DockStyle.Fill
         Me.cmbHSyozokuCD.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
-        Me.cmbHSyozokuCD.eType = GalriVik.enum_CBaseCtl_StrType.TEXT
+        Me.cmbHSyozokuCD.eType = GalriVik.enum_CBaseCtl_StrType.All
         Me.cmbHSyozokuCD.FormattingEnabled = True
         Me.cmbHSyozokuCD.iGroup = 0
         Me.cmbHSyozokuCD.iTabindex = 2
@@ -204,7 +204,6 @@ Partial Class frmKSMSE010
         Me.cmbHSyozokuCD.sInputChars = ""
         Me.cmbHSyozokuCD.Size = New System.Drawing.Size(195, 20)
         Str65.Val = ""
-        Me.cmbHSyozokuCD.sStr = Str65
         Me.cmbHSyozokuCD.TabIndex = 2
         '
         'cmbHTantoName
@@ -212,7 +211,7 @@ Partial Class frmKSMSE010
         Me.cmbHTantoName.AutoCompleteMode = System.Windows.Forms.AutoCompleteMode.Suggest
         Me.cmbHTantoName.AutoCompleteSource = System.Windows.Forms.AutoCompleteSource.ListItems
         Me.cmbHTantoName.Dock = System.Windows.Forms.DockStyle.Fill
-        Me.cmbHTantoName.eType = GalriVik.enum_CBaseCtl_StrType.TEXT
+        Me.cmbHTantoName.eType = GalriVik.enum_CBaseCtl_StrType.All
         Me.cmbHTantoName.FormattingEnabled = True
         Me.cmbHTantoName.iGroup = 0
         Me.cmbHTantoName.iTabindex = 6
@@ -228,7 +227,6 @@ Partial Class frmKSMSE010
         Me.cmbHTantoName.sInputChars = ""
         Me.cmbHTantoName.Size = New System.Drawing.Size(195, 20)
         Str67.Val = ""
-        Me.cmbHTantoName.sStr = Str67
         Me.cmbHTantoName.TabIndex = 6
         '
         'CLabel2
@@ -238,7 +236,7 @@ Partial Class frmKSMSE010
         Me.CLabel2.bSortable = False
         Me.CLabel2.Dock = System.Windows.Forms.DockStyle.Fill
         Me.CLabel2.eSortOrder = GalriVik.CLabel.enum_SortOrder.none
-        Me.CLabel2.eType = GalriVik.enum_CBaseCtl_StrType.NONE
+        Me.CLabel2.eType = GalriVik.enum_CBaseCtl_StrType.All
         Me.CLabel2.ImageAlign = System.Drawing.ContentAlignment.MiddleRight
         Me.CLabel2.Location = New System.Drawing.Point(3, 24)
         Me.CLabel2.Name = "CLabel2"
@@ -267,7 +265,7 @@ Partial Class frmKSMSE010
         Me.CLabel3.bSortable = False
         Me.CLabel3.Dock = System.Windows.Forms.DockStyle.Fill
         Me.CLabel3.eSortOrder = GalriVik.CLabel.enum_SortOrder.none
-        Me.CLabel3.eType = GalriVik.enum_CBaseCtl_StrType.NONE
+        Me.CLabel3.eType = GalriVik.enum_CBaseCtl_StrType.All
         Me.CLabel3.ImageAlign = System.Drawing.ContentAlignment.MiddleRight
         Me.CLabel3.Location = New System.Drawing.Point(3, 48)
         Me.CLabel3.Name = "CLabel3"
@@ -294,7 +292,7 @@ Partial Class frmKSMSE010
         Me.cmbHTantoCD.AutoCompleteMode = System.Windows.Forms.AutoCompleteMode.Suggest
         Me.cmbHTantoCD.AutoCompleteSource = System.Windows.Forms.AutoCompleteSource.ListItems
         Me.cmbHTantoCD.Dock = System.Windows.Forms.DockStyle.Fill
-        Me.cmbHTantoCD.eType = GalriVik.enum_CBaseCtl_StrType.TEXT
+        Me.cmbHTantoCD.eType = GalriVik.enum_CBaseCtl_StrType.All
         Me.cmbHTantoCD.FormattingEnabled = True
         Me.cmbHTantoCD.iGroup = 0
         Me.cmbHTantoCD.iTabindex = 4
@@ -310,7 +308,6 @@ Partial Class frmKSMSE010
         Me.cmbHTantoCD.sInputChars = ""
         Me.cmbHTantoCD.Size = New System.Drawing.Size(195, 20)
         Str75.Val = ""
-        Me.cmbHTantoCD.sStr = Str75
         Me.cmbHTantoCD.TabIndex = 4
         '
         'frForm
@@ -605,7 +602,7 @@ Partial Class frmKSMSE010
         Me.lblSyozokuName.bSizeChangeFlg = False
         Me.lblSyozokuName.bSortable = False
         Me.lblSyozokuName.eSortOrder = GalriVik.CLabel.enum_SortOrder.none
-        Me.lblSyozokuName.eType = GalriVik.enum_CBaseCtl_StrType.NONE
+        Me.lblSyozokuName.eType = GalriVik.enum_CBaseCtl_StrType.All
         Me.lblSyozokuName.ImageAlign = System.Drawing.ContentAlignment.MiddleRight
         Me.lblSyozokuName.Location = New System.Drawing.Point(145, 22)
         Me.lblSyozokuName.Name = "lblSyozokuName"
@@ -631,7 +628,7 @@ Partial Class frmKSMSE010
         Me.lblSyozokuNameTitle.bSizeChangeFlg = False
         Me.lblSyozokuNameTitle.bSortable = False
         Me.lblSyozokuNameTitle.eSortOrder = GalriVik.CLabel.enum_SortOrder.none
-        Me.lblSyozokuNameTitle.eType = GalriVik.enum_CBaseCtl_StrType.NONE
+        Me.lblSyozokuNameTitle.eType = GalriVik.enum_CBaseCtl_StrType.All
         Me.lblSyozokuNameTitle.ImageAlign = System.Drawing.ContentAlignment.MiddleRight
         Me.lblSyozokuNameTitle.Location = New System.Drawing.Point(145, 4)
         Me.lblSyozokuNameTitle.Name = "lblSyozokuNameTitle"
@@ -655,14 +652,14 @@ Partial Class frmKSMSE010
         'txtTantoName
         '
         Me.txtTantoName.BackColor = System.Drawing.SystemColors.Window
-        Me.txtTantoName.eType = GalriVik.enum_CBaseCtl_StrType.TEXT
+        Me.txtTantoName.eType = GalriVik.enum_CBaseCtl_StrType.All
         Me.txtTantoName.iGroup = 1
         Me.txtTantoName.iTabIndex = 18
         Me.txtTantoName.Location = New System.Drawing.Point(374, 21)
         Me.txtTantoName.MaxLength = 0
         Me.txtTantoName.Name = "txtTantoName"
         Me.txtTantoName.oCheck = Nothing
-        Me.txtTantoName.oFormatting = ""
+        Me.txtTantoName.sFormatting = ""
         Me.txtTantoName.oNameCtl = Nothing
         Me.txtTantoName.oNextCtl = Nothing
         Str94.Val = ""
@@ -685,7 +682,7 @@ Partial Class frmKSMSE010
         Me.txtTantoCD.MaxLength = 0
         Me.txtTantoCD.Name = "txtTantoCD"
         Me.txtTantoCD.oCheck = Nothing
-        Me.txtTantoCD.oFormatting = ""
+        Me.txtTantoCD.sFormatting = ""
         Me.txtTantoCD.oNameCtl = Nothing
         Me.txtTantoCD.oNextCtl = Nothing
         Str96.Val = ""
@@ -708,7 +705,7 @@ Partial Class frmKSMSE010
         Me.txtSyozokuCD.MaxLength = 0
         Me.txtSyozokuCD.Name = "txtSyozokuCD"
         Me.txtSyozokuCD.oCheck = Nothing
-        Me.txtSyozokuCD.oFormatting = ""
+        Me.txtSyozokuCD.sFormatting = ""
         Me.txtSyozokuCD.oNameCtl = Nothing
         Me.txtSyozokuCD.oNextCtl = Nothing
         Str98.Val = ""
@@ -727,7 +724,7 @@ Partial Class frmKSMSE010
         Me.lblTantoNameTitle.bSizeChangeFlg = False
         Me.lblTantoNameTitle.bSortable = False
         Me.lblTantoNameTitle.eSortOrder = GalriVik.CLabel.enum_SortOrder.none
-        Me.lblTantoNameTitle.eType = GalriVik.enum_CBaseCtl_StrType.NONE
+        Me.lblTantoNameTitle.eType = GalriVik.enum_CBaseCtl_StrType.All
         Me.lblTantoNameTitle.ImageAlign = System.Drawing.ContentAlignment.MiddleRight
         Me.lblTantoNameTitle.Location = New System.Drawing.Point(374, 4)
         Me.lblTantoNameTitle.Name = "lblTantoNameTitle"
@@ -754,7 +751,7 @@ Partial Class frmKSMSE010
         Me.lblTantoCDTitle.bSizeChangeFlg = False
         Me.lblTantoCDTitle.bSortable = False
         Me.lblTantoCDTitle.eSortOrder = GalriVik.CLabel.enum_SortOrder.none
-        Me.lblTantoCDTitle.eType = GalriVik.enum_CBaseCtl_StrType.NONE
+        Me.lblTantoCDTitle.eType = GalriVik.enum_CBaseCtl_StrType.All
         Me.lblTantoCDTitle.ImageAlign = System.Drawing.ContentAlignment.MiddleRight
         Me.lblTantoCDTitle.Location = New System.Drawing.Point(259, 4)
         Me.lblTantoCDTitle.Name = "lblTantoCDTitle"
@@ -781,7 +778,7 @@ Partial Class frmKSMSE010
         Me.lblSyozokuCDTitle.bSizeChangeFlg = False
         Me.lblSyozokuCDTitle.bSortable = False
         Me.lblSyozokuCDTitle.eSortOrder = GalriVik.CLabel.enum_SortOrder.none
-        Me.lblSyozokuCDTitle.eType = GalriVik.enum_CBaseCtl_StrType.NONE
+        Me.lblSyozokuCDTitle.eType = GalriVik.enum_CBaseCtl_StrType.All
         Me.lblSyozokuCDTitle.ImageAlign = System.Drawing.ContentAlignment.MiddleRight
         Me.lblSyozokuCDTitle.Location = New System.Drawing.Point(30, 4)
         Me.lblSyozokuCDTitle.Name = "lblSyozokuCDTitle"

@@ -38,21 +38,21 @@ Public Class frmKSMSE010
 
         With oAryParam
             .eColEnum = GetType(eBody)
-            .eDeleteMode = GalriVik.CBufferAry.enum_DelteMode.physical_DEL
+            .eDeleteMode = GalriVik.CBufferAry.enum_DelteMode.BufferDelete
 
-            .eInputMode = GalriVik.CIAry.enum_InputMode.AutoSeqPlusClear
-            .eUpdateMode = GalriVik.CBufferAry.enum_UpdateMode.physical_UPD
+            .eInputMode = GalriVik.CIAry.enum_InputMode.AddNewRow
+            .eUpdateMode = GalriVik.CBufferAry.enum_UpdateMode.SingleTable
             ' Must name the same table that FK_disp reads from.
             .sUpdateTableName = "担当マスタ"
 
             ' SyozokuCD and TantoCD are both KEY, so a row is identified by the pair; the same
             ' staff code under two departments counts as two rows.
-            .add(eBody.SyozokuCD, lblSyozokuCDTitle, txtSyozokuCD, "所属コード", GalriVik.CCol.enum_DBUpdateable.enable, GalriVik.CCol.enum_DBPrimarykey.KEY)
+            .add(eBody.SyozokuCD, lblSyozokuCDTitle, txtSyozokuCD, "所属コード", GalriVik.CCol.enum_DBAttribute.DBPrimaryKey)
             ' 所属名 comes from the join, not from 担当マスタ, so it must stay disabled for update.
-            .add(eBody.SyozokuName, lblSyozokuNameTitle, lblSyozokuName, "所属名", GalriVik.CCol.enum_DBUpdateable.disable, GalriVik.CCol.enum_DBPrimarykey.none)
+            .add(eBody.SyozokuName, lblSyozokuNameTitle, lblSyozokuName, "所属名", GalriVik.CCol.enum_DBAttribute.NoAttribute)
 
-            .add(eBody.TantoCD, lblTantoCDTitle, txtTantoCD, "担当コード", GalriVik.CCol.enum_DBUpdateable.enable, GalriVik.CCol.enum_DBPrimarykey.KEY)
-            .add(eBody.TantoName, lblTantoNameTitle, txtTantoName, "担当名", GalriVik.CCol.enum_DBUpdateable.enable, GalriVik.CCol.enum_DBPrimarykey.none)
+            .add(eBody.TantoCD, lblTantoCDTitle, txtTantoCD, "担当コード", GalriVik.CCol.enum_DBAttribute.DBPrimaryKey)
+            .add(eBody.TantoName, lblTantoNameTitle, txtTantoName, "担当名", GalriVik.CCol.enum_DBAttribute.DBUpdateable)
 
         End With
 
@@ -104,7 +104,7 @@ Public Class frmKSMSE010
         sCsql.Clear()
 
         sCsql.Add("SELECT コード ,名称 FROM 名称マスタ WHERE 分類 = '所属コード' GROUP BY コード,名称 ORDER BY コード,名称")
-        cmbHSyozokuCD.SetList(CType(sCsql, GalriVik.Str).Val, GalriVik.CComboBox.enum_WithCDflg.WithCD)
+        cmbHSyozokuCD.SetList(CType(sCsql, GalriVik.Str).Val, GalriVik.CComboBox.enum_WithCDflg.Yes)
         '-------------------------------------------------------
         '担当コード
         '-------------------------------------------------------
@@ -112,14 +112,14 @@ Public Class frmKSMSE010
         ' The code is selected as both コード and 名称, so the list shows the code itself; GROUP BY
         ' gives one entry per distinct code.
         sCsql.Add("SELECT 担当コード AS コード ,担当コード AS 名称 FROM 担当マスタ GROUP BY 担当コード ORDER BY 担当コード")
-        cmbHTantoCD.SetList(sCsql, GalriVik.CComboBox.enum_WithCDflg.WithCD)
+        cmbHTantoCD.SetList(sCsql, GalriVik.CComboBox.enum_WithCDflg.Yes)
         '-------------------------------------------------------
         '担当名
         '-------------------------------------------------------
         sCsql.Clear()
         ' GROUP BY gives one entry per distinct name even when several staff share it.
         sCsql.Add("SELECT 担当名 AS コード ,担当名 AS 名称 FROM 担当マスタ GROUP BY 担当名 ORDER BY 担当名")
-        cmbHTantoName.SetList(sCsql, GalriVik.CComboBox.enum_WithCDflg.WithCD)
+        cmbHTantoName.SetList(sCsql, GalriVik.CComboBox.enum_WithCDflg.Yes)
 
     End Sub
     '''=========================================================================
@@ -162,7 +162,7 @@ Public Class frmKSMSE010
         'コンボボックス(担当名)で抽出条件がセットされているとき
         '-----------------------------------------------------------------
         If cmbHTantoName.IsSP = False Then
-            sSQL.Add("AND 担当名 LIKE " & cmbHTantoName.getDBStr & "%")
+            sSQL.Add("AND 担当名 LIKE " & cmbHTantoName.getDBStr("", "%"))
         End If
 
         '--------------

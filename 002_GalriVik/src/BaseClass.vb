@@ -188,7 +188,7 @@ Public Class CProperty
         oSql.Clear()
         oSql.Add("SELECT プロパティ名,値 FROM プロパティマスタ")
         ' The system ID is matched as the upper-cased enum member name.
-        oSql.Add("WHERE システムID=" & Str.setDBStr(UCase(CEnum.getMemberName(CApp.eSystemID.GetType(), CApp.eSystemID)), ""))
+        oSql.Add("WHERE システムID=" & Str.setDBStr(UCase(CEnum.getMemberName(CApp.eSystemID.GetType(), CApp.eSystemID))))
         oSql.Add("  AND EXE名='ALL'")
         rs = CApp.DB.OpenCur(oSql, "CPROPERTY")
         Do While rs = True
@@ -205,8 +205,8 @@ Public Class CProperty
 
         oSql.Clear()
         oSql.Add("SELECT プロパティ名,値 FROM プロパティマスタ")
-        oSql.Add("WHERE システムID = " & Str.setDBStr(UCase(CEnum.getMemberName(CApp.eSystemID.GetType(), CApp.eSystemID)), ""))
-        oSql.Add("  AND EXE名 = " & Str.setDBStr(CApp.ExeName(), ""))
+        oSql.Add("WHERE システムID = " & Str.setDBStr(UCase(CEnum.getMemberName(CApp.eSystemID.GetType(), CApp.eSystemID))))
+        oSql.Add("  AND EXE名 = " & Str.setDBStr(CApp.ExeName()))
         rs = CApp.DB.OpenCur(oSql, "CPROPERTY")
         Do While rs = True
             sKey = CApp.Cols("プロパティ名")
@@ -264,8 +264,8 @@ Public Class CSeq
             sSql.Clear()
             ' The definition row with 採番年月日 "00000000" holds the digit count, minimum, maximum
             ' and format for the type. Without it nothing is issued and "" is returned.
-            sSql.Add("SELECT * FROM 連番管理マスタ WHERE 連番種別 = " & Str.setDBStr(wsSeqSyubetu, ""))
-            sSql.Add("AND 採番年月日 = " & Str.setDBStr(pC_sYMD_DefineRecord, ""))
+            sSql.Add("SELECT * FROM 連番管理マスタ WHERE 連番種別 = " & Str.setDBStr(wsSeqSyubetu))
+            sSql.Add("AND 採番年月日 = " & Str.setDBStr(pC_sYMD_DefineRecord))
             If woDB.GetRecord(sSql, IDB.enum_WithSchema.No) = False Then
                 Call CMsg.Errors("連番管理マスタに連番種別の定義（採番年月日=空白)のレコードが存在しません。")
                 GetSeq = ""
@@ -309,7 +309,7 @@ Public Class CSeq
 
             sSql.Clear()
             sSql.Add("SELECT 連番,最小値,最大値 FROM 連番管理マスタ")
-            sSql.Add("WHERE 連番種別 = " & Str.setDBStr(wsSeqSyubetu, ""))
+            sSql.Add("WHERE 連番種別 = " & Str.setDBStr(wsSeqSyubetu))
             sSql.Add("AND 採番年月日 = " & oStrY.setDBStr)
             rs = woDB.GetRecord(sSql, IDB.enum_WithSchema.No)
 
@@ -326,7 +326,7 @@ Public Class CSeq
 
                 sSql.Clear()
                 sSql.Add("UPDATE 連番管理マスタ SET 連番 = " + Num.setDBNum(dSeq))
-                sSql.Add("WHERE 連番種別 = " & Str.setDBStr(wsSeqSyubetu, ""))
+                sSql.Add("WHERE 連番種別 = " & Str.setDBStr(wsSeqSyubetu))
                 sSql.Add("AND 採番年月日 = " & oStrY.setDBStr)
                 rs = woDB.Execute(sSql)
 
@@ -435,7 +435,7 @@ Public Class CSql
     ''' the list is a Dictionary.
     ''' </summary>
     Public Sub AddIns(ByVal wiCol As String, ByVal wiVal As String)
-        oList.Add(wiCol, Str.setDBStr(wiVal, ""))
+        oList.Add(wiCol, Str.setDBStr(wiVal))
     End Sub
     '----------------
     ' Num.setDBNum()
@@ -828,7 +828,7 @@ Public Class CSqlParser
         ' Max lengths are matched by position, so the table's column order must equal the
         ' select list order.
         For i = 0 To oCols.Count - 1
-            c = oCols.get_Itembyindex(i)
+            c = oCols.Itembyindex(i)
             c.MaxLength = dt.Columns(i).MaxLength
         Next
         '----------------
@@ -840,7 +840,7 @@ Public Class CSqlParser
         ' below.
         co.Add(New Str("SELECT"))
         For i = 0 To oCols.Count - 1
-            c = oCols.get_Itembyindex(i)
+            c = oCols.Itembyindex(i)
 
             co.Add(New Str("max(length(" + Str.TrimCRLF(c.sSelectInside) + ")) AS " + GetNoAliasColumnName(c.ColumnName) + ","))
         Next
@@ -853,7 +853,7 @@ Public Class CSqlParser
         co.Val = co.Replace("[WHERE]", "")
         If CApp.DB.GetRecord(co, IDB.enum_WithSchema.No) = True Then
             For i = 0 To oCols.Count - 1
-                c = oCols.get_Itembyindex(i)
+                c = oCols.Itembyindex(i)
 
                 c.iDispLength = CApp.DB(GetNoAliasColumnName(c.ColumnName)).iNum
             Next
@@ -911,7 +911,7 @@ Public Class CSqlParser
     End Function
     Default Public ReadOnly Property Item(ByVal wiIndex As Integer) As IDBCol
         Get
-            Return oCols.get_Itembyindex(wiIndex)
+            Return oCols.Itembyindex(wiIndex)
         End Get
     End Property
     Public Property oCols() As CDic(Of String, IDBCol)

@@ -17,6 +17,9 @@ End Interface
 Public Interface ICtlary_HasMaxLengh
     WriteOnly Property iMaxLength As Integer
 End Interface
+Public Interface IBaseCtl_Attribute
+    Property oAttribute As CBaseCtl_CtlAttribute
+End Interface
 Public Interface IBaseCtl_Lock
     WriteOnly Property Lock As Boolean
 End Interface
@@ -32,6 +35,7 @@ End Interface
 Public Interface IBaseCtl_KeypressCtrl
     Inherits IBaseCtl_Attribute
     Property eType As enum_CBaseCtl_StrType
+    Property iMaxLength As Integer
     Property Text() As String
     Sub OnEnter(e As System.EventArgs)
     Sub OnLeave(e As EventArgs)

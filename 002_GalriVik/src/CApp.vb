@@ -464,7 +464,7 @@ Public Class CApp
         If Str.IsSP(wsSelectTitle) = False Then
             oPara.sTitle = wsSelectTitle
         Else
-            oPara.sTitle = oP.iCol(0).ColumnName & "検索"
+            oPara.sTitle = oP(0).ColumnName & "検索"
         End If
         oPara.bAutoSearch = False
         oPara.bNecessarySearch = False
@@ -472,7 +472,7 @@ Public Class CApp
         oPara.sWhere = oP.sWhere
         oPara.sOrder = oP.sGroupby & vbCrLf & oP.sHaving & vbCrLf
         For ii As Integer = 0 To oP.Count - 1
-            oPara.oLstWinCol.Add(oP.iCol(ii))
+            oPara.oLstWinCol.Add(oP(ii))
         Next
         Dim oForm As New CLstwin
         oForm.Init(oPara)

@@ -192,7 +192,7 @@ Public Class CBufferAry
             ' Columns without a control are skipped, so only on-screen values decide.
             If IsNothing(CColAry.oCtl) Then
                 'コントロールにはない
-            ElseIf Not Str.IsSP(CColAry.Item(iCtlIndex)) Then
+            ElseIf Not Str.IsSP(CColAry.sCtlVal(iCtlIndex)) Then
                 ValidLine = True
                 Exit For
             End If

@@ -81,7 +81,7 @@ Public Class CComboBox
     End Property
 
     '    iMaxLength
-    Public Property iMaxLength() As Integer Implements IBaseCtl_Attribute.iMaxLength
+    Public Property iMaxLength() As Integer Implements IBaseCtl_KeypressCtrl.iMaxLength
         Get
             Return MaxLength
         End Get
@@ -283,7 +283,7 @@ Public Class CComboBox
         End Set
     End Property
 
-    Public Property sInputChars() As String Implements IBaseCtl_Attribute.sInputChars
+    Public Property sInputChars() As String
         Get
             Return oAttribute.sInputChars
         End Get
@@ -368,13 +368,13 @@ Public Class CComboBox
         End If
     End Sub
     '入力チェック可変用　関数
-    Public Sub Init(ByVal wi_oCheck As CCheck) Implements IBaseCtl_Attribute.Init
+    Public Sub Init(ByVal wi_oCheck As CCheck)
         Init()
         Me.oCheck = wi_oCheck
     End Sub
 
     '    　sql直接入力
-    Public Sub Init(ByVal sSQL As String) Implements IBaseCtl_Attribute.Init
+    Public Sub Init(ByVal sSQL As String)
         Init(New CCheck(Me, sSQL, "コードが無効です。", Nothing))
     End Sub
 
@@ -627,7 +627,7 @@ Public Class CComboBox
     'DB用テキストの取得
     Public Function getDBStr(Optional ByVal wsBefStr As String = "", Optional ByVal wsAftStr As String = "") As String
         ' In Code mode this wraps the item code, not the displayed name.
-        Return Str.setDBStr(wsBefStr & Me.sBufferValue & wsAftStr, "")
+        Return Str.setDBStr(wsBefStr & Me.sBufferValue & wsAftStr)
     End Function
 
     'オブジェクトに応じたフォーマットを行う

@@ -86,11 +86,13 @@ Public Class CDBPostgreSQL
 
     Private Function GetDBErrMsg(ByVal ex As NpgsqlException) As String
         Dim oStr = New Str()
+        Dim oPgEx As PostgresException = TryCast(ex, PostgresException)
+        If oPgEx Is Nothing Then Return "DBエラー=[" & ex.Message & "]"
         oStr.Add("DBエラー=[" &
-              ex.Code & "," &
-              ex.BaseMessage & "," &
-              ex.Detail & "," &
-              ex.ErrorSql)
+              oPgEx.SqlState & "," &
+              oPgEx.MessageText & "," &
+              oPgEx.Detail & "," &
+              oPgEx.Statement?.SQL)
         Return oStr.Val
     End Function
 

@@ -50,7 +50,7 @@ Public Class CDateTimePicker
     Return True
   End Function
 
-  Public Property iMaxLength() As Integer
+  Public Property iMaxLength() As Integer Implements IBaseCtl_KeypressCtrl.iMaxLength
     Get
       ' Derived from the name of the base Format value, not from the displayed pattern. The
       ' constructor sets the base to Custom and the shadowing Format never changes it. The setter

@@ -443,7 +443,7 @@ Public Class CDates
         End If
         ' With 1988, "20070131" becomes "190131"; "00" pads single-digit era years, so 1989 gives
         ' "01".
-        yy = Format(yy - p_iWarekiConv, "00")
+        yy = Format(yy.S2Int - p_iWarekiConv, "00")
         ' There is no Try here, so an exception from the constructor reaches the caller.
         If bxFlag = True Then
             YmdToEmd = New CDates(Trim(yy) & "/" & mm & "/" & dd)
@@ -486,7 +486,7 @@ Public Class CDates
                 mm = Mid(d, 5, 2)
                 bxFlag = False
             End If
-            yy = Format(yy - p_iWarekiConv, "00")
+            yy = Format(yy.S2Int - p_iWarekiConv, "00")
             If bxFlag = True Then '文字列の日付にする
                 YmToEm = New CDates(Trim(yy) & "/" & mm)
             Else

@@ -231,7 +231,7 @@ Public Class CExcel
 
         Try
             ' An Application that still responds is reused rather than starting another Excel.
-            If CExcel.isExcelObj(p_oExcelObj) Then Return True
+            If isExcelObj(p_oExcelObj) Then Return True
 
             p_oExcelObj = CreateObject("Excel.Application")
             p_sExcelPath = p_oExcelObj.Application.Path & "\" & "EXCEL.EXE"
@@ -452,7 +452,7 @@ Public Class CExcel
     REM ワークシートをパスワードで保護する
     Public Function ProtectSheet(ByRef wi_sSheet As String, ByRef wi_sPwd As String) As Boolean
         Dim oSheet As Worksheet
-        If Not CExcel.isExcelObj(p_oExcelObj) Then
+        If Not isExcelObj(p_oExcelObj) Then
             Warning("EXCEL帳票作成処理でEXCELがオープンされていません。")
             Return False
         End If
@@ -476,7 +476,7 @@ Public Class CExcel
     End Function
     Public Function Excel_UnprotectSheet(ByRef wi_sSheet As String, ByRef wi_sPwd As String) As Boolean
         Dim oSheet As Worksheet
-        If Not CExcel.isExcelObj(p_oExcelObj) Then
+        If Not isExcelObj(p_oExcelObj) Then
             Warning("EXCEL帳票作成処理でEXCELがオープンされていません。")
             Return False
         End If

@@ -302,13 +302,13 @@ Public Class CIAry
             oBuffer.Item(wiID, iIndex) = value
             If Me.getLLine_ScnTopLine <= iIndex _
             And iIndex <= Me.getLLine_ScnTopLine + Me.iLines _
-            And Not IsNothing(oBuffer.item(wiID).oCtl) Then
-                oBuffer.item(wiID).oCtl.item(iIndex).sBufferValue = value
-                If TypeOf (oBuffer.item(wiID).oCtl.item(iIndex)) Is IBaseCtl_KeypressCtrl Then
-                    CType(oBuffer.item(wiID).oCtl.item(iIndex), IBaseCtl_KeypressCtrl).Check()
+            And Not IsNothing(oBuffer(wiID).oCtl) Then
+                oBuffer(wiID).oCtl.item(iIndex).sBufferValue = value
+                If TypeOf (oBuffer(wiID).oCtl.item(iIndex)) Is IBaseCtl_KeypressCtrl Then
+                    CType(oBuffer(wiID).oCtl.item(iIndex), IBaseCtl_KeypressCtrl).Check()
                 End If
-                If TypeOf (oBuffer.item(wiID).oCtl.item(iIndex)) Is IBaseCtl_Format Then
-                    CType(oBuffer.item(wiID).oCtl.item(iIndex), IBaseCtl_Format).Formating()
+                If TypeOf (oBuffer(wiID).oCtl.item(iIndex)) Is IBaseCtl_Format Then
+                    CType(oBuffer(wiID).oCtl.item(iIndex), IBaseCtl_Format).Formating()
                 End If
             End If
         End Set
@@ -835,7 +835,7 @@ Public Class CIAry
                     Me.oBuffer.AddCol(wParm.iEnumID, wParm.sColName, Nothing, _
                         wParm.sDBColName, wParm.eDBAttribute)
                 Else
-                    Me.oBuffer.AddCol(wParm.iEnumID, Nothing, _
+                    Me.oBuffer.AddCol(wParm.iEnumID, CType(Nothing, CCtlAry), _
                        wParm.sDBColName, wParm.eDBAttribute)
 
                 End If

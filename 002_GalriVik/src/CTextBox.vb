@@ -84,7 +84,7 @@ Public Class CTextBox
         End Set
     End Property
 
-    Public Property iMaxLength() As Integer
+    Public Property iMaxLength() As Integer Implements IBaseCtl_KeypressCtrl.iMaxLength
         Get
             Return MyBase.MaxLength
         End Get
