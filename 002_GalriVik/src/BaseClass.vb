@@ -124,7 +124,7 @@ Public Class CProperty
         End If
         ' A path without a drive letter and colon is taken relative to the executable's
         ' folder.
-        If sFile.Regexp("[A-Za-z]\:") = False Then
+        If sFile.Regexp("[A-Za-z]\:") = False And Not IO.Path.IsPathRooted(sFile) Then
             sFile = CApp.ExePath() + "\" & sFile
         End If
         f = New System.IO.FileInfo(sFile)
@@ -171,7 +171,7 @@ Public Class CProperty
         oSql.Add("SELECT プロパティ名,値 FROM プロパティマスタ")
         oSql.Add("WHERE システムID='ALL'")
         oSql.Add("  AND EXE名='ALL'")
-        rs = CApp.DB.OpenCur(oSql, "CPROPERTY")
+        rs = CApp.DB.OpenCur(oSql, "CPROPERTY") AndAlso CApp.DB.Fetch("CPROPERTY")
         Do While rs = True
             sKey = CApp.Cols("プロパティ名")
             sVal = CApp.Cols("値")
@@ -190,7 +190,7 @@ Public Class CProperty
         ' The system ID is matched as the upper-cased enum member name.
         oSql.Add("WHERE システムID=" & Str.setDBStr(UCase(CEnum.getMemberName(CApp.eSystemID.GetType(), CApp.eSystemID))))
         oSql.Add("  AND EXE名='ALL'")
-        rs = CApp.DB.OpenCur(oSql, "CPROPERTY")
+        rs = CApp.DB.OpenCur(oSql, "CPROPERTY") AndAlso CApp.DB.Fetch("CPROPERTY")
         Do While rs = True
             sKey = CApp.Cols("プロパティ名")
             sVal = CApp.Cols("値")
@@ -207,7 +207,7 @@ Public Class CProperty
         oSql.Add("SELECT プロパティ名,値 FROM プロパティマスタ")
         oSql.Add("WHERE システムID = " & Str.setDBStr(UCase(CEnum.getMemberName(CApp.eSystemID.GetType(), CApp.eSystemID))))
         oSql.Add("  AND EXE名 = " & Str.setDBStr(CApp.ExeName()))
-        rs = CApp.DB.OpenCur(oSql, "CPROPERTY")
+        rs = CApp.DB.OpenCur(oSql, "CPROPERTY") AndAlso CApp.DB.Fetch("CPROPERTY")
         Do While rs = True
             sKey = CApp.Cols("プロパティ名")
             sVal = CApp.Cols("値")
@@ -272,10 +272,10 @@ Public Class CSeq
                 Exit Function
             End If
 
-            dketasu = CApp.Cols("桁数").Num
-            dSaisyo = CApp.Cols("最小値").Num
-            dSaidai = CApp.Cols("最大値").Num
-            sFmt = CApp.Cols("フォーマット")
+            dketasu = woDB("桁数").Num
+            dSaisyo = woDB("最小値").Num
+            dSaidai = woDB("最大値").Num
+            sFmt = woDB("フォーマット")
 
             ' Blank settings fall back to 5 digits and a minimum of 1. The maximum becomes all
             ' nines of that width, so 5 digits gives 99999, and the format becomes all zeros

@@ -75,7 +75,7 @@ Public Class CApp
         End If
         Dim sName As Str
         Dim sFullName As String = ExeFullName()
-        Dim iPos As Integer = InStrRev(sFullName, "\")
+        Dim iPos As Integer = InStrRev(sFullName, IO.Path.DirectorySeparatorChar)
         sName = New Str(sFullName)
         sName.MidB(iPos + 1, -1)
         sName.LeftB(InStr(sName.Val, ".") - 1)

@@ -47,11 +47,11 @@ Public Class CDBPostgreSQL
         Try
             Dim StrCnct = New Str()
             StrCnct.Add("Server=" & Host)
-            StrCnct.Add(";Portr=5432")
+            StrCnct.Add(";Port=5432")
             StrCnct.Add(";Database=" & wsDBName)
             StrCnct.Add(";User Id=" & Uid)
             StrCnct.Add(";Password=" & Pwd)
-            StrCnct.Add(";Pooling=True;MinPoolSize=2; Encoding=UNICODE;Timeout=60")
+            StrCnct.Add(";Pooling=True;MinPoolSize=2; Encoding=UTF8;Timeout=60")
             p_oCn.ConnectionString = StrCnct.Val
 
             CApp.Wait()
@@ -191,6 +191,7 @@ Public Class CDBPostgreSQL
         bRet = True
         If rd.Read() = False Then bRet = False
         SetCols(rd, weWithSchema)
+        rd.Close()
         Return bRet
     End Function
 
@@ -199,7 +200,7 @@ Public Class CDBPostgreSQL
         If CurIndex = pC_sDefaultCurIndex Then CurIndex = CApp.ExeName()
         Dim rd As NpgsqlDataReader
         rd = p_oReaders(CurIndex)
-        If rd.Read() = False Then Return False
+        If rd.Read() = False Then rd.Close() : Return False
         SetCols(rd)
         Return (True)
     End Function
@@ -214,7 +215,7 @@ Public Class CDBPostgreSQL
             oCol.ColumnName = UCase(reader.GetName(iPtr))
             ''空でなければセット
             If reader.HasRows Then
-                sTypeName = reader.GetDataTypeName(iPtr)
+                sTypeName = reader.GetPostgresType(iPtr).InternalName
                 oCol.sDbColTypeName = sTypeName
                 If reader.IsDBNull(iPtr) Then
                     oCol.SetNull()  'ここでは文字ではなくnullとする。必要な時にnullのはず
