@@ -38,7 +38,7 @@ Public Class frmKSMSE010
 
         With oAryParam
             .eColEnum = GetType(eBody)
-            .eDeleteMode = GalriVik.CBufferAry.enum_DelteMode.BufferDelete
+            .eDeleteMode = GalriVik.CBufferAry.enum_DelteMode.DeleteMark
 
             .eInputMode = GalriVik.CIAry.enum_InputMode.AddNewRow
             .eUpdateMode = GalriVik.CBufferAry.enum_UpdateMode.SingleTable
@@ -112,14 +112,14 @@ Public Class frmKSMSE010
         ' The code is selected as both コード and 名称, so the list shows the code itself; GROUP BY
         ' gives one entry per distinct code.
         sCsql.Add("SELECT 担当コード AS コード ,担当コード AS 名称 FROM 担当マスタ GROUP BY 担当コード ORDER BY 担当コード")
-        cmbHTantoCD.SetList(sCsql, GalriVik.CComboBox.enum_WithCDflg.Yes)
+        cmbHTantoCD.SetList(sCsql, GalriVik.CComboBox.enum_WithCDflg.No)
         '-------------------------------------------------------
         '担当名
         '-------------------------------------------------------
         sCsql.Clear()
         ' GROUP BY gives one entry per distinct name even when several staff share it.
         sCsql.Add("SELECT 担当名 AS コード ,担当名 AS 名称 FROM 担当マスタ GROUP BY 担当名 ORDER BY 担当名")
-        cmbHTantoName.SetList(sCsql, GalriVik.CComboBox.enum_WithCDflg.Yes)
+        cmbHTantoName.SetList(sCsql, GalriVik.CComboBox.enum_WithCDflg.No)
 
     End Sub
     '''=========================================================================
