@@ -29,12 +29,12 @@ Public Class CParaFile
         End If
 
         Try
-            Dim xs As New System.Xml.Serialization.XmlSerializer(oCol.GetType)
+            Dim xs As New System.Runtime.Serialization.DataContractSerializer(oCol.GetType)
             ' FileMode.Create overwrites an existing file of the same name.
             Dim fs As New System.IO.FileStream(sFileName, System.IO.FileMode.Create)
 
             'シリアル化して書き込む
-            xs.Serialize(fs, oCol)
+            xs.WriteObject(fs, oCol)
 
             fs.Close()
         Catch ex As Exception
@@ -51,12 +51,12 @@ Public Class CParaFile
         Try
             ' The serializer type comes from the passed list, so oCol must not be Nothing. On
             ' success it is replaced by the loaded list.
-            Dim xs As New System.Xml.Serialization.XmlSerializer(oCol.GetType)
+            Dim xs As New System.Runtime.Serialization.DataContractSerializer(oCol.GetType)
             Dim fs As New System.IO.FileStream(sFileName, _
                 System.IO.FileMode.Open)
 
             'シリアル化されたオブジェクトを読み込んで、逆シリアル化する
-            oCol = xs.Deserialize(fs)
+            oCol = xs.ReadObject(fs)
 
             fs.Close()
             ' Loading deletes the file afterwards, so a saved list can be read back only once.

@@ -19,8 +19,8 @@ Public Class CEncry
 
         ii = 0
         Dim sKeyStr As New Str(sKey)
-        For jj As Integer = 0 To CInt(iBitSize / 8) + 1
-            oStr.Add(sKeyStr.Mid(ii, 1))
+        For jj As Integer = 0 To CInt(iBitSize / 8) - 1
+            oStr.Add(sKeyStr.Mid(ii + 1, 1))
             ii += 1
             If ii > sKeyStr.Len - 1 Then
                 ii = 0

@@ -9,9 +9,13 @@ Public Class Screen
     End Sub
 
     '''<summary>プログラムの起動と同じく DirectClient・PostgreSQL で初期化する</summary>
+    Public Shared Sub Entry()
+        If Assembly.GetEntryAssembly() Is Nothing Then AppDomain.CurrentDomain.ExecuteAssembly(GetType(Screen).Assembly.Location)
+    End Sub
+
     Public Shared Sub Init()
         If p_bInit Then Return
-        If Assembly.GetEntryAssembly() Is Nothing Then AppDomain.CurrentDomain.ExecuteAssembly(GetType(Screen).Assembly.Location)
+        Entry()
         Assert.True(CApp.Init(CApp.enum_SystemID.DirectClient, CApp.enum_DBType.PostgreSQL))
         p_bInit = True
     End Sub
