@@ -278,8 +278,8 @@ Public Class CSeq
             sFmt = woDB("フォーマット")
 
             ' Blank settings fall back to 5 digits and a minimum of 1. The maximum becomes all
-            ' nines of that width, so 5 digits gives 99999, and the format becomes all zeros
-            ' of that width.
+            ' nines of that width, so 5 digits gives 99999, and the format becomes the number
+            ' alone, zero-padded to that width.
             If Double.IsNaN(dketasu) = True Then
                 dketasu = pC_sDefuaultSeqKetasu
             End If
@@ -290,7 +290,7 @@ Public Class CSeq
                 dSaidai = Double.Parse(New String("9"c, CInt(dketasu)))
             End If
             If Str.IsSP(sFmt) Then
-                sFmt = New String("0"c, CInt(dketasu))
+                sFmt = "[SEQ]"
             End If
 
             ' A blank date takes the database's current date as YYYYMMDD, so each day starts

@@ -152,8 +152,7 @@ Public Class CDic(Of TKEY, TVAL)
     Public Sub RemovebyKey(ByVal sKey As TKEY)
         ' A missing key is ignored.
         If Me.oDic.ContainsKey(sKey) Then
-            Me.RemoveAt(Me.oDic(sKey))
-            Me.oDic.Remove(sKey)
+            RemoveByIndex(Me.oDic(sKey))
         End If
     End Sub
     ''' <summary>
@@ -165,8 +164,10 @@ Public Class CDic(Of TKEY, TVAL)
         Me.RemoveAt(Index)
         Dim sT As TKEY
         Dim item As KeyValuePair(Of TKEY, Integer)
-        For Each item In p_oDic
+        For Each item In p_oDic.ToList()
             If item.Value = Index Then sT = item.Key
+            ' Later items moved up one place, so their keys follow them.
+            If item.Value > Index Then p_oDic(item.Key) = item.Value - 1
         Next
         p_oDic.Remove(sT)
     End Sub

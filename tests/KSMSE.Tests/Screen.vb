@@ -50,10 +50,15 @@ Public Class Screen
         Next
     End Sub
 
-    Public Shared Function Open(Of T As {Form, New})() As T
+    '''<summary>これから出るダイアログを記録して閉じる</summary>
+    Public Shared Sub Watch()
         Init()
         oDialogs.Clear()
         p_oTimer.Start()
+    End Sub
+
+    Public Shared Function Open(Of T As {Form, New})() As T
+        Watch()
         Dim oFrm As New T
         oFrm.Show()
         Application.DoEvents()

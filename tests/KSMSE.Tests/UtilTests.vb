@@ -67,8 +67,10 @@ Public Class UtilTests
         o("zz") = "ignored"
         Assert.Equal(2, o.Count)
         Assert.Throws(Of KeyNotFoundException)(Function() o("zz"))
-        o.RemovebyKey("b")
-        Assert.False(o.ContainsKey("b"))
+        o.Add("c", "w")
+        o.RemovebyKey("a")
+        Assert.False(o.ContainsKey("a"))
+        Assert.Equal({"y", "w"}, {o("b"), o("c")})
         Assert.Equal({3, 2, 1}, New CList(Of Integer)({1, 2, 3}).sortReverse().ToArray())
     End Sub
 
