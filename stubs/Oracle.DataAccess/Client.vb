@@ -226,7 +226,7 @@ Namespace Oracle.DataAccess.Client
             Return CType(ExecuteDbDataReader(CommandBehavior.Default), OracleDataReader)
         End Function
         Protected Overrides Function ExecuteDbDataReader(behavior As CommandBehavior) As DbDataReader
-            Return New OracleDataReader(OracleException.Run(Function() p_oPg.ExecuteReader(behavior)))
+            Return OracleException.Run(Function() New OracleDataReader(p_oPg.ExecuteReader(behavior)))
         End Function
         Public Overrides Function ExecuteNonQuery() As Integer
             Return OracleException.Run(Function() p_oPg.ExecuteNonQuery())
@@ -267,10 +267,11 @@ Namespace Oracle.DataAccess.Client
         End Function
         Protected Overrides Sub SetRowUpdatingHandler(adapter As DbDataAdapter)
             Dim oDA As OracleDataAdapter = CType(adapter, OracleDataAdapter)
+            ' Called with the old adapter when it is let go, and with the new one before it is set.
             If adapter Is DataAdapter Then
-                AddHandler oDA.RowUpdating, AddressOf OnRowUpdating
-            Else
                 RemoveHandler oDA.RowUpdating, AddressOf OnRowUpdating
+            Else
+                AddHandler oDA.RowUpdating, AddressOf OnRowUpdating
             End If
         End Sub
         Private Sub OnRowUpdating(sender As Object, e As RowUpdatingEventArgs)
@@ -278,20 +279,41 @@ Namespace Oracle.DataAccess.Client
         End Sub
     End Class
 
+    '''<summary>
+    '''Oracle keeps any number of readers open on one connection; PostgreSQL one at a time. So the
+    '''reader takes every row at once and frees the connection.
+    '''</summary>
     Public Class OracleDataReader
         Inherits DbDataReader
-        Private ReadOnly p_oPg As NpgsqlDataReader
+        Private ReadOnly p_sNames As New List(Of String)
+        Private ReadOnly p_oTypes As New List(Of Type)
+        Private ReadOnly p_oRows As New List(Of Object())
+        Private ReadOnly p_oSchema As DataTable
+        Private ReadOnly p_iRecordsAffected As Integer
+        Private p_iRow As Integer = -1
+        Private p_bClosed As Boolean
 
         Friend Sub New(ByVal oPg As NpgsqlDataReader)
-            p_oPg = oPg
+            For i As Integer = 0 To oPg.FieldCount - 1
+                p_sNames.Add(oPg.GetName(i))
+                p_oTypes.Add(oPg.GetFieldType(i))
+            Next
+            If oPg.FieldCount > 0 Then p_oSchema = oPg.GetSchemaTable()
+            Do While oPg.Read()
+                Dim oValues(oPg.FieldCount - 1) As Object
+                oPg.GetValues(oValues)
+                p_oRows.Add(oValues)
+            Loop
+            oPg.Close()
+            p_iRecordsAffected = oPg.RecordsAffected
         End Sub
 
-        ''' <summary>Oracle gives unquoted names in capitals.</summary>
+        '''<summary>Oracle gives unquoted names in capitals.</summary>
         Public Overrides Function GetName(ordinal As Integer) As String
-            Return p_oPg.GetName(ordinal).ToUpperInvariant()
+            Return p_sNames(ordinal).ToUpperInvariant()
         End Function
         Public Overrides Function GetProviderSpecificFieldType(ordinal As Integer) As Type
-            Dim t As Type = p_oPg.GetFieldType(ordinal)
+            Dim t As Type = p_oTypes(ordinal)
             If t Is GetType(String) OrElse t Is GetType(Char) Then Return GetType(Types.OracleString)
             If t Is GetType(DateTime) Then Return GetType(Types.OracleDate)
             If t Is GetType(Byte()) Then Return GetType(Types.OracleBlob)
@@ -299,130 +321,138 @@ Namespace Oracle.DataAccess.Client
             Return t
         End Function
         Public Function GetOracleDecimal(ByVal i As Integer) As Types.OracleDecimal
-            Return New Types.OracleDecimal(Convert.ToDecimal(p_oPg.GetValue(i)))
+            Return New Types.OracleDecimal(Convert.ToDecimal(GetValue(i)))
         End Function
         Public Function GetOracleBlob(ByVal i As Integer) As Types.OracleBlob
-            Return New Types.OracleBlob(CType(p_oPg.GetValue(i), Byte()))
+            Return New Types.OracleBlob(CType(GetValue(i), Byte()))
         End Function
         Public Function GetOracleClob(ByVal i As Integer) As Types.OracleClob
-            Return New Types.OracleClob(p_oPg.GetString(i))
+            Return New Types.OracleClob(GetString(i))
         End Function
         Public Function GetOracleBFile(ByVal i As Integer) As Types.OracleBFile
-            Return New Types.OracleBFile(CType(p_oPg.GetValue(i), Byte()))
+            Return New Types.OracleBFile(CType(GetValue(i), Byte()))
         End Function
 
         Default Public Overrides ReadOnly Property Item(ordinal As Integer) As Object
             Get
-                Return p_oPg(ordinal)
+                Return GetValue(ordinal)
             End Get
         End Property
         Default Public Overrides ReadOnly Property Item(name As String) As Object
             Get
-                Return p_oPg.GetValue(GetOrdinal(name))
+                Return GetValue(GetOrdinal(name))
             End Get
         End Property
         Public Overrides ReadOnly Property Depth As Integer
             Get
-                Return p_oPg.Depth
+                Return 0
             End Get
         End Property
         Public Overrides ReadOnly Property FieldCount As Integer
             Get
-                Return p_oPg.FieldCount
+                Return p_sNames.Count
             End Get
         End Property
         Public Overrides ReadOnly Property HasRows As Boolean
             Get
-                Return p_oPg.HasRows
+                Return p_oRows.Count > 0
             End Get
         End Property
         Public Overrides ReadOnly Property IsClosed As Boolean
             Get
-                Return p_oPg.IsClosed
+                Return p_bClosed
             End Get
         End Property
         Public Overrides ReadOnly Property RecordsAffected As Integer
             Get
-                Return p_oPg.RecordsAffected
+                Return p_iRecordsAffected
             End Get
         End Property
         Public Overrides Sub Close()
-            p_oPg.Close()
+            p_bClosed = True
         End Sub
         Public Overrides Function GetBoolean(ordinal As Integer) As Boolean
-            Return p_oPg.GetBoolean(ordinal)
+            Return Convert.ToBoolean(GetValue(ordinal))
         End Function
         Public Overrides Function GetByte(ordinal As Integer) As Byte
-            Return p_oPg.GetByte(ordinal)
+            Return Convert.ToByte(GetValue(ordinal))
         End Function
         Public Overrides Function GetBytes(ordinal As Integer, dataOffset As Long, buffer() As Byte, bufferOffset As Integer, length As Integer) As Long
-            Return p_oPg.GetBytes(ordinal, dataOffset, buffer, bufferOffset, length)
+            Dim b As Byte() = CType(GetValue(ordinal), Byte())
+            If buffer Is Nothing Then Return b.Length
+            Dim n As Integer = CInt(Math.Min(length, b.Length - dataOffset))
+            Array.Copy(b, dataOffset, buffer, bufferOffset, n)
+            Return n
         End Function
         Public Overrides Function GetChar(ordinal As Integer) As Char
-            Return p_oPg.GetChar(ordinal)
+            Return Convert.ToChar(GetValue(ordinal))
         End Function
         Public Overrides Function GetChars(ordinal As Integer, dataOffset As Long, buffer() As Char, bufferOffset As Integer, length As Integer) As Long
-            Return p_oPg.GetChars(ordinal, dataOffset, buffer, bufferOffset, length)
+            Dim c As Char() = GetString(ordinal).ToCharArray()
+            If buffer Is Nothing Then Return c.Length
+            Dim n As Integer = CInt(Math.Min(length, c.Length - dataOffset))
+            Array.Copy(c, dataOffset, buffer, bufferOffset, n)
+            Return n
         End Function
         Public Overrides Function GetDataTypeName(ordinal As Integer) As String
-            Return p_oPg.GetDataTypeName(ordinal)
+            Return GetProviderSpecificFieldType(ordinal).Name
         End Function
         Public Overrides Function GetDateTime(ordinal As Integer) As Date
-            Return p_oPg.GetDateTime(ordinal)
+            Return Convert.ToDateTime(GetValue(ordinal))
         End Function
         Public Overrides Function GetDecimal(ordinal As Integer) As Decimal
-            Return p_oPg.GetDecimal(ordinal)
+            Return Convert.ToDecimal(GetValue(ordinal))
         End Function
         Public Overrides Function GetDouble(ordinal As Integer) As Double
-            Return p_oPg.GetDouble(ordinal)
+            Return Convert.ToDouble(GetValue(ordinal))
         End Function
         Public Overrides Function GetEnumerator() As IEnumerator
             Return New DbEnumerator(Me)
         End Function
         Public Overrides Function GetFieldType(ordinal As Integer) As Type
-            Return p_oPg.GetFieldType(ordinal)
+            Return p_oTypes(ordinal)
         End Function
         Public Overrides Function GetFloat(ordinal As Integer) As Single
-            Return p_oPg.GetFloat(ordinal)
+            Return Convert.ToSingle(GetValue(ordinal))
         End Function
         Public Overrides Function GetGuid(ordinal As Integer) As Guid
-            Return p_oPg.GetGuid(ordinal)
+            Return CType(GetValue(ordinal), Guid)
         End Function
         Public Overrides Function GetInt16(ordinal As Integer) As Short
-            Return p_oPg.GetInt16(ordinal)
+            Return Convert.ToInt16(GetValue(ordinal))
         End Function
         Public Overrides Function GetInt32(ordinal As Integer) As Integer
-            Return p_oPg.GetInt32(ordinal)
+            Return Convert.ToInt32(GetValue(ordinal))
         End Function
         Public Overrides Function GetInt64(ordinal As Integer) As Long
-            Return p_oPg.GetInt64(ordinal)
+            Return Convert.ToInt64(GetValue(ordinal))
         End Function
         Public Overrides Function GetOrdinal(name As String) As Integer
-            For i As Integer = 0 To p_oPg.FieldCount - 1
-                If String.Equals(p_oPg.GetName(i), name, StringComparison.OrdinalIgnoreCase) Then Return i
-            Next
-            Return p_oPg.GetOrdinal(name)
+            Return p_sNames.FindIndex(Function(s) String.Equals(s, name, StringComparison.OrdinalIgnoreCase))
         End Function
         Public Overrides Function GetSchemaTable() As DataTable
-            Return p_oPg.GetSchemaTable()
+            Return p_oSchema
         End Function
         Public Overrides Function GetString(ordinal As Integer) As String
-            Return Convert.ToString(p_oPg.GetValue(ordinal))
+            Return Convert.ToString(GetValue(ordinal))
         End Function
         Public Overrides Function GetValue(ordinal As Integer) As Object
-            Return p_oPg.GetValue(ordinal)
+            Return p_oRows(p_iRow)(ordinal)
         End Function
         Public Overrides Function GetValues(values() As Object) As Integer
-            Return p_oPg.GetValues(values)
+            Dim n As Integer = Math.Min(values.Length, FieldCount)
+            Array.Copy(p_oRows(p_iRow), values, n)
+            Return n
         End Function
         Public Overrides Function IsDBNull(ordinal As Integer) As Boolean
-            Return p_oPg.IsDBNull(ordinal)
+            Return TypeOf GetValue(ordinal) Is DBNull
         End Function
         Public Overrides Function NextResult() As Boolean
-            Return OracleException.Run(Function() p_oPg.NextResult())
+            Return False
         End Function
         Public Overrides Function Read() As Boolean
-            Return OracleException.Run(Function() p_oPg.Read())
+            If p_iRow < p_oRows.Count Then p_iRow += 1
+            Return p_iRow < p_oRows.Count
         End Function
     End Class
 End Namespace
