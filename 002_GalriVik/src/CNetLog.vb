@@ -144,7 +144,8 @@ End Class
 
             If System.Runtime.Remoting.Channels.ChannelServices.RegisteredChannels.Length = 0 Then
                 Dim ipcChannel As New System.Runtime.Remoting.Channels.Ipc.IpcClientChannel
-                System.Runtime.Remoting.Channels.ChannelServices.RegisterChannel(ipcChannel, True)
+                ' Mono's IPC channel (a Unix socket) cannot be secured, so security is asked for on .NET only.
+                System.Runtime.Remoting.Channels.ChannelServices.RegisterChannel(ipcChannel, Type.GetType("Mono.Runtime") Is Nothing)
             End If
 
             oObj = CType(Activator.GetObject( _
@@ -248,7 +249,7 @@ End Class
         Dim sPath As New Str(CApp.oProperty("ログファイル"))
         If Str.IsSP(sPath) Then Exit Sub
 
-        If sPath.Regexp("[A-Za-z]:\\") = False Then
+        If sPath.Regexp("[A-Za-z]:\\") = False And Not IO.Path.IsPathRooted(sPath) Then
             sPath = CApp.ExePath & "\" & sPath
         End If
 

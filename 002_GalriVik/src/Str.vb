@@ -613,8 +613,9 @@ Public Class Str
 
 #Region "Public Shared関数:データベース用の文字列に変換する"
     Public Overloads Shared Function setDBStr(ByVal wsBefStr As String, ByVal sSrc As Str, Optional ByVal wsAftStr As String = "") As Str
-        Dim wsRet As Str
-        wsRet = New Str("")
+        ' Strings and Strings.Mid, not Str: each step through Str.Val would trim the space just added.
+        Dim wsRet As String
+        wsRet = ""
 
         Dim w_iCnt As Integer
         Dim w_sOrg As Str
@@ -624,11 +625,11 @@ Public Class Str
             ' Doubles each single quote and each backslash: it's becomes 'it''s', and a\b becomes
             ' 'a\\b'.
             If Mid(w_sOrg, w_iCnt, 1) = "'" Then
-                wsRet = wsRet & Mid(w_sOrg, w_iCnt, 1) & "'"
+                wsRet = wsRet & Strings.Mid(w_sOrg, w_iCnt, 1) & "'"
             ElseIf Mid(w_sOrg, w_iCnt, 1) = "\" Then
-                wsRet = wsRet & Mid(w_sOrg, w_iCnt, 1) & "\"
+                wsRet = wsRet & Strings.Mid(w_sOrg, w_iCnt, 1) & "\"
             Else
-                wsRet &= Mid(w_sOrg, w_iCnt, 1)
+                wsRet &= Strings.Mid(w_sOrg, w_iCnt, 1)
             End If
         Next
         ' The prefix and suffix go inside the quotes: setDBStr("%", "ab", "%") gives '%ab%'.

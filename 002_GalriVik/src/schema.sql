@@ -21,20 +21,20 @@ INSERT INTO 連番管理マスタ VALUES ('セッション番号', '00000000', N
 INSERT INTO 連番管理マスタ VALUES ('ログSEQ', '00000000', NULL, 8, 1, 99999999, '[YMD][SEQ]');
 
 CREATE TABLE ログ (
-    ログ連番          varchar(20) PRIMARY KEY,
-    会社コード        varchar(20),
-    システムID        varchar(20),
-    プログラムID      varchar(50),
-    プログラムVER     varchar(20),
+    ログ連番          text PRIMARY KEY,
+    会社コード        text,
+    システムID        text,
+    プログラムID      text,
+    プログラムVER     text,
     メッセージ        text,
-    OSVER             varchar(100),
-    OSUSER            varchar(50),
-    コンピュータ名    varchar(50),
-    フレームワークVER varchar(50),
+    OSVER             text,
+    OSUSER            text,
+    コンピュータ名    text,
+    フレームワークVER text,
     コールスタック    text,
     エラーソース      text,
     エラーメッセージ  text,
-    ログレベル        varchar(20),
+    ログレベル        text,
     SQL文             text,
-    ログ日時          varchar(20)
+    ログ日時          text
 );

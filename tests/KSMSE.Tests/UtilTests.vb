@@ -14,7 +14,7 @@ Public Class UtilTests
 
     <Fact>
     Public Sub Str_SetDBStr_QuotesAndDoublesQuotesAndBackslashes()
-        Assert.Equal("'it''s'", Str.setDBStr(New Str("it's")).Val)
+        Assert.Equal("'it''s a b'", Str.setDBStr(New Str(" it's a b ")).Val)
         Assert.Equal("'a\\b'", Str.setDBStr(New Str("a\b")).Val)
         Assert.Equal("'%ab%'", Str.setDBStr("%", New Str("ab"), "%").Val)
     End Sub
