@@ -687,7 +687,7 @@ Public Class CSqlParser
         If intorder_by > 0 Then
             sOrderby = Str.TrimCRLF(oUpperSql.Mid(intorder_by))
         Else
-            intorder_by = oUpperSql.Len
+            intorder_by = oUpperSql.Len + 1
         End If
         intHaving = oUpperSql.InStrRev("HAVING")
         If intHaving > 0 Then

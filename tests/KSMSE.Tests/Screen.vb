@@ -39,9 +39,18 @@ Public Class Screen
         AddHandler p_oTimer.Tick, AddressOf CloseDialogs
     End Sub
 
+    '''<summary>次に開いたダイアログで一度だけ行う操作（なければ閉じるだけ）</summary>
+    Public Shared oOnDialog As Action(Of Form)
+
     Private Shared Sub CloseDialogs(sender As Object, e As EventArgs)
         For Each oFrm As Form In Application.OpenForms.Cast(Of Form).ToList()
             If Not oFrm.Modal Then Continue For
+            If oOnDialog IsNot Nothing Then
+                Dim oAct = oOnDialog
+                oOnDialog = Nothing
+                oAct(oFrm)
+                Continue For
+            End If
             Dim oField As FieldInfo = oFrm.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
             Dim sText As String = If(oField Is Nothing, Nothing, CStr(oField.GetValue(oFrm)))
             If sText Is Nothing Then sText = String.Join(vbLf, oFrm.Controls.Cast(Of Control).Select(Function(c) c.Text))

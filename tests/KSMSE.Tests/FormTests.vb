@@ -1,0 +1,209 @@
+'''<summary>L8 コード検索ウィンドウ、L9 基本フォームとコントロール</summary>
+<Collection("DB")>
+Public Class FormTests
+    Public Sub New()
+        Screen.Watch()
+        Screen.Sql("DELETE FROM 担当マスタ")
+        Screen.Sql("INSERT INTO 担当マスタ VALUES ('100','11','山田太郎'),('200','21','佐藤花子'),('100','12','山本一郎')")
+    End Sub
+
+    Private Const pC_sSelect As String = "SELECT 担当コード, 担当名 FROM 担当マスタ WHERE 所属コード = '100'"
+
+    Private Shared oSeen As New List(Of String)
+
+    '''<summary>検索ウィンドウで F4 検索し、iLine 行目をクリックして F12 で選ぶ</summary>
+    Private Shared Sub PickRow(ByVal iLine As Integer)
+        Screen.oOnDialog = Sub(f)
+                               Screen.Key(f, Keys.F4)
+                               Dim oAry As CIAry = CType(f, CLstwin).oIAry
+                               oSeen.Clear()
+                               For i As Integer = 0 To oAry.oBuffer.getMaxBuff() - 1
+                                   oSeen.Add(oAry("担当名", i).Val)
+                               Next
+                               Dim oCell = CType(oAry.oCol.Itembyindex(oAry.oCol.Count - 1)(iLine), Control)
+                               GetType(Control).GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(oCell, {EventArgs.Empty})
+                               Screen.Key(f, Keys.F12)
+                           End Sub
+    End Sub
+
+    <Fact>
+    Public Sub L8_SelectCD_ReturnsTheRowPickedByF12AndNothingAfterF8()
+        PickRow(1)
+        Dim oRow = CApp.SelectCD(pC_sSelect, "担当検索")
+        Assert.Equal(New HashSet(Of String) From {"山田太郎", "山本一郎"}, New HashSet(Of String)(oSeen))
+        Assert.NotNull(oRow)
+        Assert.Contains(oRow("担当コード"), {"11", "12"})
+        Assert.Equal(oSeen(1), oRow("担当名"))
+
+        Screen.oOnDialog = Sub(f) Screen.Key(f, Keys.F8)
+        Assert.Null(CApp.SelectCD(pC_sSelect))
+    End Sub
+
+    <Fact>
+    Public Sub L8_SearchButtonOfATextBoxPutsTheChosenCodeIntoIt()
+        Using oFrm As New CForm
+            Dim oText As New CTextBox With {.Name = "txtTanto", .eType = enum_CBaseCtl_StrType.All, .Width = 120, .sSelectSQL = New Str(pC_sSelect)}
+            oFrm.Controls.Add(oText)
+            oFrm.Show()
+            Application.DoEvents()
+            Dim oButton = CType(oText.Controls.Find("txtTanto_SelectCDbtn", False)(0), Button)
+            PickRow(1)
+            oButton.PerformClick()
+            Assert.Equal(oSeen(1), Screen.Scalar("SELECT 担当名 FROM 担当マスタ WHERE 担当コード = '" & oText.Text & "'"))
+        End Using
+    End Sub
+
+    Private Enum eCol
+        SyozokuCD
+        TantoCD
+        TantoName
+    End Enum
+
+    '''<summary>一件の画面：所属コード・担当コード・担当名の入力欄を持つ CForm</summary>
+    Private Shared Function RecordForm(ByRef oCtls As CTextBox()) As CForm
+        Dim oFrm As New CForm
+        oCtls = Enumerable.Range(0, 3).Select(Function(i) New CTextBox With {.Name = "txt" & i, .eType = enum_CBaseCtl_StrType.All, .Top = i * 25}).ToArray()
+        oFrm.Controls.AddRange(oCtls)
+        oFrm.Show()
+        Application.DoEvents()
+        Return oFrm
+    End Function
+
+    <Theory, InlineData(CIForm.enum_UpdateMode.FullAuto), InlineData(CIForm.enum_UpdateMode.SingleTable)>
+    Public Sub L9_CIForm_ReadsARecordAndWritesTheEditBack(ByVal eMode As CIForm.enum_UpdateMode)
+        Dim oCtls As CTextBox() = Nothing
+        Using oFrm = RecordForm(oCtls)
+            Dim o As New CIForm(GetType(eCol)) With {.eUpdateMode = eMode, .sUpdateTableName = "担当マスタ"}
+            o.AddCol(eCol.SyozokuCD, oCtls(0), "所属コード", CCol.enum_DBAttribute.DBPrimaryKey)
+            o.AddCol(eCol.TantoCD, oCtls(1), "担当コード", CCol.enum_DBAttribute.DBPrimaryKey)
+            o.AddCol(eCol.TantoName, oCtls(2), "担当名")
+            o.Init("SELECT 所属コード, 担当コード, 担当名 FROM 担当マスタ WHERE 担当コード = '21'")
+            Assert.Equal({"200", "21", "佐藤花子"}, oCtls.Select(Function(c) c.Text).ToArray())
+            Assert.Equal(40, oCtls(2).iMaxLength)
+            oCtls(2).Text = "佐藤次郎"
+            o.WriteBuff()
+            Assert.True(o.Update())
+            Assert.Equal("佐藤次郎", Screen.Scalar("SELECT 担当名 FROM 担当マスタ WHERE 担当コード = '21'"))
+            o.Clear()
+            Assert.Equal({"", "", ""}, oCtls.Select(Function(c) c.Text).ToArray())
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub L9_CIForm_CheckRefusesAnUnknownCode()
+        Dim oCtls As CTextBox() = Nothing
+        Using oFrm = RecordForm(oCtls)
+            Dim oOK As New CButton With {.iID = 6, .Top = 100}
+            oFrm.Controls.Add(oOK)
+            oFrm.Init()
+            oCtls(0).Init("SELECT 名称 FROM 名称マスタ WHERE 分類 = '所属コード' AND コード = '[CODE]'")
+            Dim o As New CIForm(GetType(eCol))
+            o.AddCol(eCol.SyozokuCD, oCtls(0), "所属コード")
+            oCtls(0).Focus()
+            oCtls(0).Text = "999"
+            Assert.False(o.Check())
+            oCtls(0).Focus()
+            oCtls(0).Text = "100"
+            Assert.True(o.Check())
+        End Using
+    End Sub
+
+    '''<summary>入力欄に 1 文字打ったとき、フォームのキーフィルタが受け付けるか</summary>
+    Private Shared Function Accepts(ByVal oFrm As CForm, ByVal oCtl As CTextBox, ByVal c As Char, Optional ByVal iCaret As Integer = 0) As Boolean
+        oCtl.Focus()
+        Application.DoEvents()
+        oCtl.Select(iCaret, 0)
+        Dim e As New KeyPressEventArgs(c)
+        GetType(Control).GetMethod("OnKeyPress", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(oFrm, {e})
+        Return Not e.Handled
+    End Function
+
+    <Fact>
+    Public Sub L9_KeyFilter_DigitsDatesAndNumbersWithAFormat()
+        Dim oCtls As CTextBox() = Nothing
+        Using oFrm = RecordForm(oCtls)
+            oCtls(0).eType = enum_CBaseCtl_StrType.NumCD
+            oCtls(1).eType = enum_CBaseCtl_StrType.Date_enum
+            oCtls(2).eType = enum_CBaseCtl_StrType.Num
+            oCtls(2).sFormatting = "-##.#"
+            Assert.Equal({True, False, False}, {Accepts(oFrm, oCtls(0), "7"c), Accepts(oFrm, oCtls(0), "A"c), Accepts(oFrm, oCtls(0), "-"c)})
+            Assert.Equal({True, False}, {Accepts(oFrm, oCtls(1), "2"c), Accepts(oFrm, oCtls(1), "/"c)})
+            Assert.True(Accepts(oFrm, oCtls(2), "-"c))
+            oCtls(2).Text = "12"
+            Assert.Equal({False, True, False}, {Accepts(oFrm, oCtls(2), "3"c, 2), Accepts(oFrm, oCtls(2), "."c, 2), Accepts(oFrm, oCtls(2), "-"c, 2)})
+            oCtls(2).Text = "12.5"
+            Assert.Equal({False, False}, {Accepts(oFrm, oCtls(2), "6"c, 4), Accepts(oFrm, oCtls(2), "."c, 4)})
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub L9_KeyFilter_AlphabetsHankakuAndZenkaku()
+        Dim oCtls As CTextBox() = Nothing
+        Using oFrm = RecordForm(oCtls)
+            oCtls(0).eType = enum_CBaseCtl_StrType.UpperAlphabet
+            oCtls(1).eType = enum_CBaseCtl_StrType.Hankaku
+            oCtls(2).eType = enum_CBaseCtl_StrType.Zenkaku
+            Assert.Equal({True, True, False}, {Accepts(oFrm, oCtls(0), "a"c), Accepts(oFrm, oCtls(0), "Z"c), Accepts(oFrm, oCtls(0), "#"c)})
+            Assert.Equal({True, True, False}, {Accepts(oFrm, oCtls(1), "ｱ"c), Accepts(oFrm, oCtls(1), "#"c), Accepts(oFrm, oCtls(1), "あ"c)})
+            Assert.Equal({True, True, False}, {Accepts(oFrm, oCtls(2), "あ"c), Accepts(oFrm, oCtls(2), "Ａ"c), Accepts(oFrm, oCtls(2), "A"c)})
+            oCtls(2).eType = enum_CBaseCtl_StrType.All
+            Assert.True(Accepts(oFrm, oCtls(2), "#"c))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub L9_Formatters_CutNumbersToTheFormatAndSplitDates()
+        Assert.Equal("345.67", CForm.CtlFormatNumber("12345.678", New Str("###.##")))
+        Assert.Equal("abc", CForm.CtlFormatNumber("abc", New Str("###")))
+        Assert.Equal("12", CForm.CtlFormatNumber("12", New Str("")))
+        Assert.Equal("2007/01/31", CForm.CtlFormatDate("20070131"))
+        Assert.Equal("19/01/31", CForm.CtlFormatDate("190131"))
+        Assert.Equal("01/31", CForm.CtlFormatDate("0131"))
+        Assert.Equal("123", CForm.CtlFormatDate("123"))
+    End Sub
+
+    <Fact>
+    Public Sub L9_FKeys_RunTheirActionsOnlyWhenSet()
+        Using oFrm As New CForm
+            Dim oCalls As New List(Of Integer)
+            oFrm.Controls.Add(New CButton With {.iID = 3, .CausesValidation = False})
+            oFrm.Controls.Add(New CButton With {.iID = 5, .CausesValidation = False, .Left = 80})
+            oFrm.Show()
+            Dim oFK As New CCmdfs
+            oFK.add(3, "F3 表示", Sub() oCalls.Add(3))
+            oFrm.setFK(oFK)
+            Screen.Key(oFrm, Keys.F3)
+            Screen.Key(oFrm, Keys.F5)
+            Assert.Equal({3}, oCalls.ToArray())
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub L9_Controls_KeepAndClearTheirValues()
+        Using oFrm As New CForm
+            Dim oCheck As New CCheckBox
+            Dim oCombo As New CComboBox With {.DropDownStyle = ComboBoxStyle.DropDownList}
+            Dim oList As New CListBox
+            Dim oDate As New CDateTimePicker
+            Dim oLink As New CLinkLabel
+            Dim oGrp As New CRadioGrp
+            oGrp.Controls.Add(New CRadioButton With {.sCode = "1", .Text = "男"})
+            oGrp.Controls.Add(New CRadioButton With {.sCode = "2", .Text = "女", .Top = 20})
+            oFrm.Controls.AddRange({oCheck, oCombo, oList, oDate, oLink, oGrp})
+            oFrm.Show()
+            oCombo.SetList("SELECT コード, 名称 FROM 名称マスタ WHERE 分類 = '所属コード' ORDER BY コード", CComboBox.enum_WithCDflg.Yes)
+            oList.Items.AddRange({"a", "b"})
+
+            Dim oValues As New Dictionary(Of IBaseCtl, String) From {{oCheck, "1"}, {oCombo, "200"}, {oList, "b"}, {oDate, "20070131"}, {oLink, "リンク"}, {oGrp, "2"}}
+            For Each kv In oValues
+                kv.Key.sBufferValue = New Str(kv.Value)
+            Next
+            Assert.Equal(oValues.Values.ToArray(), oValues.Keys.Select(Function(c) c.sBufferValue.Val).ToArray())
+            Assert.Equal("200:営業部", oCombo.Text)
+            For Each c In {oCheck, oCombo, oLink}
+                CType(c, IBaseCtl).Clear()
+            Next
+            Assert.Equal({"0", "", ""}, {oCheck.sBufferValue.Val, oCombo.sBufferValue.Val, oLink.sBufferValue.Val})
+        End Using
+    End Sub
+End Class
