@@ -710,7 +710,7 @@ Public Class CExcel
 
 
             If Not Str.IsSP(oSectionDef.sPageNoFormat) Then
-                .Range(oSectionDef.sPageNoLoc).Value = oSectionDef.GetPageNo(iCurrentPageNum, iMaxPageNum)
+                Me.oCurentWorksheet.Range(oSectionDef.sPageNoLoc).Value = oSectionDef.GetPageNo(iCurrentPageNum, iMaxPageNum)
             End If
             ' Counts detail rows on the current page, starting at 1.
             Dim iCurrentPageIndex As Integer = 1
@@ -752,7 +752,7 @@ Public Class CExcel
                     End If
 
                     If Not Str.IsSP(oSectionDef.sPageNoFormat) Then
-                        .Range(oSectionDef.sPageNoLoc).Value = oSectionDef.GetPageNo(iCurrentPageNum, iMaxPageNum)
+                        Me.oCurentWorksheet.Range(oSectionDef.sPageNoLoc).Value = oSectionDef.GetPageNo(iCurrentPageNum, iMaxPageNum)
                     End If
                     iCurrentPageNum += 1
                     iCurrentPageIndex = 1
