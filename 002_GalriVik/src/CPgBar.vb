@@ -131,7 +131,7 @@ Public Class CPgBar
             'グループが前のグループと異なる　
 
             'カレントグループのインデックス
-            Dim iCurGIdx As Integer = oGroupCollection.IndexOfKey(p_sCurGroup)
+            Dim iCurGIdx As Integer = oGroupCollection.IndexOfKey(wi_sGroup)
 
             '前のグループ数を加算する
             For i As Integer = 0 To iCurGIdx - 1

@@ -204,6 +204,15 @@ Public Class FormTests
                 CType(c, IBaseCtl).Clear()
             Next
             Assert.Equal({"0", "", ""}, {oCheck.sBufferValue.Val, oCombo.sBufferValue.Val, oLink.sBufferValue.Val})
+
+            Dim oBar As New CPgBar
+            oFrm.Controls.Add(oBar)
+            oBar.AddGroup("読込", 4)
+            oBar.AddGroup("書込", 4, 50)
+            oBar.CountUp("読込")
+            Assert.Equal(17, oBar.Value)
+            oBar.CountUp("書込")
+            Assert.Equal(75, oBar.Value)
         End Using
     End Sub
 End Class
