@@ -93,6 +93,7 @@ Public Class DBTests
         Try
             Dim o As New CDatatable("SELECT 分類, コード, 名称 FROM 名称マスタ WHERE 分類 = 'T_DB' ORDER BY コード")
             Assert.Equal(3, o.Count())
+            Assert.Equal("3", New CDataview(o) With {.Sort = "コード DESC"}("コード"))
             o("名称", 1) = "弐"
             o.Rows(0).Delete()
             Dim oNew = o.NewRow()

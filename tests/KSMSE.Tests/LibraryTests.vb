@@ -124,16 +124,4 @@ Public Class LibraryTests
         Assert.Equal(IDBCol.enum_Zenkaku.Yes, o(1).eZenkaku)
         Assert.False(New CSqlParser("SELECT 1", CSqlParser.enum_WithSchema.No).bSuccess)
     End Sub
-
-    <Fact>
-    Public Sub L5_CDatatable_FillsUpdatesAndViews()
-        Dim o As New CDatatable("SELECT 所属コード, 担当コード, 担当名 FROM 担当マスタ ORDER BY 担当コード")
-        Assert.Equal(2, o.Count())
-        Assert.Equal("佐藤花子", o("担当名", 1))
-        o("担当名", 1) = "佐藤次郎"
-        o.Update()
-        Assert.Equal("佐藤次郎", Screen.Scalar("SELECT 担当名 FROM 担当マスタ WHERE 担当コード = '21'"))
-        Dim oView As New CDataview(o) With {.Sort = "担当コード DESC"}
-        Assert.Equal("21", oView("担当コード"))
-    End Sub
 End Class
