@@ -380,6 +380,7 @@ Public Class CApp
             sMsg.AddwithCr("元ファイル(" & InFileName & ")")
             sMsg.AddwithCr("先ファイル(" & OutFileName & ")")
             CMsg.Errors(sMsg)
+            Return False
         End Try
 
         Return True

@@ -444,11 +444,11 @@ Public Class CDates
         ' With 1988, "20070131" becomes "190131"; "00" pads single-digit era years, so 1989 gives
         ' "01".
         yy = Format(yy.S2Int - p_iWarekiConv, "00")
-        ' There is no Try here, so an exception from the constructor reaches the caller.
+        ' The era text is set through Val: the constructor would check it as a Western date.
         If bxFlag = True Then
-            YmdToEmd = New CDates(Trim(yy) & "/" & mm & "/" & dd)
+            YmdToEmd = New CDates With {.Val = Trim(yy) & "/" & mm & "/" & dd}
         Else
-            YmdToEmd = New CDates(Trim(yy) & mm & dd)
+            YmdToEmd = New CDates With {.Val = Trim(yy) & mm & dd}
         End If
     End Function
     ''' <summary>
@@ -488,9 +488,9 @@ Public Class CDates
             End If
             yy = Format(yy.S2Int - p_iWarekiConv, "00")
             If bxFlag = True Then '文字列の日付にする
-                YmToEm = New CDates(Trim(yy) & "/" & mm)
+                YmToEm = New CDates With {.Val = Trim(yy) & "/" & mm}
             Else
-                YmToEm = New CDates(Trim(yy) & mm)
+                YmToEm = New CDates With {.Val = Trim(yy) & mm}
             End If
         Catch ex As Exception                                  ' 正しくない
             Return New CDates
@@ -732,7 +732,7 @@ Public Class CDates
             Case "ee/MM"
                 w_Str2 = w_Str.Left(2) & "/" & w_Str.Mid(3, 2)
         End Select
-        Return New CDates(w_Str2)
+        Return New CDates With {.Val = w_Str2}
     End Function
     ''' <summary>
     ''' 日付を書式に従って文字列に変換する

@@ -694,9 +694,6 @@ Public Class CExcel
 
             Me.oCurentWorksheet = oTargetSheet
 
-            If oP.lMaxRecCount > 0 And oSectionDef.iPageDetailLines <> -1 Then
-                iMaxPageNum = CInt(Num.RoundUp(oP.lMaxRecCount / oP.lMaxRecCount, 0))
-            End If
             ' [WHERE] is replaced by " AND " plus the section condition, so the SQL must already
             ' contain a WHERE clause. Example: "... WHERE A=1 [WHERE]" with "B=2" gives "... WHERE
             ' A=1  AND B=2".
@@ -707,14 +704,18 @@ Public Class CExcel
                 oSql.Val = oSql.Replace("[WHERE]", " AND " & oP.sWhere).Val
             End If
             Dim dtDetail As New CDatatable(CStr(oSql), CDatatable.enum_GetSchema.No)
-
-
-            If Not Str.IsSP(oSectionDef.sPageNoFormat) Then
-                Me.oCurentWorksheet.Range(oSectionDef.sPageNoLoc).Value = oSectionDef.GetPageNo(iCurrentPageNum, iMaxPageNum)
+            ' The page count is the rows over the lines of a page: 7 rows of 2 lines give 4 pages.
+            If Not Str.IsSP(oSectionDef.sPageNoLoc) Then oP.lMaxRecCount = dtDetail.Rows.Count
+            If oP.lMaxRecCount > 0 And oSectionDef.iPageDetailLines <> -1 Then
+                iMaxPageNum = CInt(Num.RoundUp(oP.lMaxRecCount / oSectionDef.iPageDetailLines, 0))
             End If
+
             ' Counts detail rows on the current page, starting at 1.
             Dim iCurrentPageIndex As Integer = 1
             iCurrentPageNum = 1
+            If Not Str.IsSP(oSectionDef.sPageNoFormat) Then
+                Me.oCurentWorksheet.Range(oSectionDef.sPageNoLoc).Value = oSectionDef.GetPageNo(iCurrentPageNum, iMaxPageNum)
+            End If
 
             Dim oNowLoc As CLoc
             If Str.IsSP(oSectionDef.sBaseStartLoc) Then
@@ -751,10 +752,13 @@ Public Class CExcel
                         Me.oCurentWorksheet.HPageBreaks.Add(Cell(1, oNowLoc.Y))
                     End If
 
-                    If Not Str.IsSP(oSectionDef.sPageNoFormat) Then
-                        Me.oCurentWorksheet.Range(oSectionDef.sPageNoLoc).Value = oSectionDef.GetPageNo(iCurrentPageNum, iMaxPageNum)
-                    End If
                     iCurrentPageNum += 1
+                    If Not Str.IsSP(oSectionDef.sPageNoFormat) Then
+                        ' Each page's number goes to its own copy of the cell, one page height lower.
+                        Dim oPageNoLoc As New CLoc(oSectionDef.sPageNoLoc)
+                        If Not Str.IsSP(oSectionDef.sCellFormatPage) Then oPageNoLoc.Y += (iCurrentPageNum - 1) * oSectionDef.GetPageHeight()
+                        Cell(oPageNoLoc).Value = oSectionDef.GetPageNo(iCurrentPageNum, iMaxPageNum)
+                    End If
                     iCurrentPageIndex = 1
                 End If
                 If Not Str.IsSP(oSectionDef.sCellFormatLine) Then

@@ -76,8 +76,8 @@ Public Class Num
         Dim w_oStr As New Str
 
         w_dDflg = Math.Pow(10, wi_iDflg * -1)
-        ' Multiplies by 10 to the wi_iDflg power, then keeps the text before the decimal point.
-        w_oStr.Val = Format(wi_dVal / w_dDflg, "0.0")
+        ' Multiplies by 10 to the wi_iDflg power, then keeps the whole part, unrounded.
+        w_oStr.Val = CStr(Fix(wi_dVal / w_dDflg))
         w_iIdx = InStr(w_oStr.Val, ".")
         If w_iIdx > 0 Then
             ' Cutting the text moves negatives toward zero: -3.7 with 0 digits gives -3.

@@ -164,9 +164,9 @@ Public Class Str
 
         stTemp = Left(String1, iPos - 1)
         ' The bytes before the match, plus 1, give a 1-based byte position. For "アA" searching
-        ' "A", the character position is 2, the prefix "ア" has 2 bytes under a Shift-JIS system
-        ' code page, and the result is 3.
-        Return System.Text.Encoding.Default.GetByteCount(stTemp) + 1
+        ' "A", the character position is 2, the prefix "ア" has 2 bytes in Shift-JIS (as LenB counts)
+        ' and the result is 3.
+        Return System.Text.Encoding.GetEncoding("Shift_JIS").GetByteCount(stTemp) + 1
     End Function
     '文字列オーバーロード
     Public Overloads Shared Function InStrB(ByVal String1 As Str, ByVal string2 As Str) As Integer
@@ -622,12 +622,9 @@ Public Class Str
         w_sOrg = New Str(sSrc)
 
         For w_iCnt = 1 To w_sOrg.Len
-            ' Doubles each single quote and each backslash: it's becomes 'it''s', and a\b becomes
-            ' 'a\\b'.
+            ' Doubles each single quote: it's becomes 'it''s'. A backslash is kept as it is.
             If Mid(w_sOrg, w_iCnt, 1) = "'" Then
                 wsRet = wsRet & Strings.Mid(w_sOrg, w_iCnt, 1) & "'"
-            ElseIf Mid(w_sOrg, w_iCnt, 1) = "\" Then
-                wsRet = wsRet & Strings.Mid(w_sOrg, w_iCnt, 1) & "\"
             Else
                 wsRet &= Strings.Mid(w_sOrg, w_iCnt, 1)
             End If
@@ -671,10 +668,10 @@ Public Class Str
 #Region "Public Shared関数:データベース用の文字列に変換する"
     Public Shared Function SetDBStrS(ByVal sSrc As Str) As Str
         Dim w_sOrg As String = CType(setDBStr(sSrc, ""), Str)
-        If CType(w_sOrg, Str).IsSP Then
+        If sSrc.IsSP Then
             Return "' '"
         Else
-            Return "'" & w_sOrg & "'"
+            Return w_sOrg
         End If
     End Function
     Public Function SetDBStrS() As Str

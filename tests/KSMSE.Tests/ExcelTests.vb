@@ -29,7 +29,7 @@ Public Class ExcelTests
             oForm.Cell("A2").Value = "コード"
             oForm.Cell("A2").Style.Font.Bold = True
             Rows(oBook.AddWorksheet("セクション定義"),
-                 {"明細", "A3", "", "PORT", "2", "", "D1", "[PAGENUM]頁", "A1:D4", "", "", "", "SELECT 担当コード, 担当名 FROM 担当マスタ WHERE 1 = 1 [WHERE] ORDER BY 担当コード"},
+                 {"明細", "A3", "", "PORT", "2", "", "D1", "[PAGENUM]/[MAXPAGE]頁", "A1:D4", "", "", "", "SELECT 担当コード, 担当名 FROM 担当マスタ WHERE 1 = 1 [WHERE] ORDER BY 担当コード"},
                  {"所属", "F1", "", "LAND", "", "", "", "", "", "", "", "", "SELECT コード, 名称 FROM 名称マスタ WHERE 分類 = '所属コード' [WHERE] ORDER BY コード"})
             Rows(oBook.AddWorksheet("項目定義"),
                  {"明細", "コード", "担当コード", "A3", "", "", "A2"},
@@ -44,6 +44,7 @@ Public Class ExcelTests
 
     <Fact>
     Public Sub L10_FormatSlit_WritesTheSectionsPagesAndHidesTheDefinitions()
+        Screen.Sql("INSERT INTO 担当マスタ VALUES ('200','22','b'),('200','23','c'),('200','24','d'),('200','25','e')")
         Dim sOut As String = IO.Path.Combine(p_sDir, "out.xlsx")
         Dim o As New CExcel
         Assert.True(o.Init())
@@ -56,7 +57,7 @@ Public Class ExcelTests
             Assert.Equal({"21", "佐藤花子"}, {oSheet.Cell("A7").GetString(), oSheet.Cell("B7").GetString()})
             Assert.True(oSheet.Cell("A7").Style.Font.Bold)
             Assert.Contains(4, oSheet.PageSetup.RowBreaks)
-            Assert.EndsWith("頁", oSheet.Cell("D1").GetString())
+            Assert.Equal({"1/4頁", "2/4頁", "3/4頁", "4/4頁"}, {oSheet.Cell("D1").GetString(), oSheet.Cell("D5").GetString(), oSheet.Cell("D9").GetString(), oSheet.Cell("D13").GetString()})
             Assert.Equal({"100", "200", ""}, {oSheet.Cell("F1").GetString(), oSheet.Cell("G1").GetString(), oSheet.Cell("H1").GetString()})
             Assert.Equal("営業部", oSheet.Cell("G2").GetString())
             For Each sName In {"セクション定義", "項目定義", "非表示シート"}
@@ -64,6 +65,20 @@ Public Class ExcelTests
             Next
             Assert.Equal(5, oBook.Worksheets.Count)
         End Using
+    End Sub
+
+    <Fact>
+    Public Sub L10_FormatSlit_OnePageReport_AndAMissingTemplateIsRefused()
+        Dim sOut As String = IO.Path.Combine(p_sDir, "one.xlsx")
+        Dim o As New CExcel
+        Assert.True(o.Init())
+        o.AddWhere("明細", "所属コード = '200'")
+        Assert.True(o.FormatSlit(Template(), sOut))
+        Using oBook As New XLWorkbook(sOut)
+            Assert.Equal("1/1頁", oBook.Worksheet("帳票_Formated").Cell("D1").GetString())
+        End Using
+        Assert.False(New CExcel().FormatSlit(IO.Path.Combine(p_sDir, "none.xlsx"), IO.Path.Combine(p_sDir, "none_out.xlsx")))
+        Assert.Contains(Screen.oDialogs, Function(s) s.Contains("ファイルのコピーに失敗しました"))
     End Sub
 
     <Fact>

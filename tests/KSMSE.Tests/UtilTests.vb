@@ -10,13 +10,15 @@ Public Class UtilTests
         Assert.Equal(3, Str.LenB(New Str("アA")))
         Assert.Equal("アイ", Str.LeftB(New Str("アイウ"), 4).Val)
         Assert.Equal("イウ", Str.MidB(New Str("アイウ"), 3).Val)
+        Assert.Equal(3, Str.InStrB(New Str("アA"), New Str("A")))
     End Sub
 
     <Fact>
-    Public Sub Str_SetDBStr_QuotesAndDoublesQuotesAndBackslashes()
+    Public Sub Str_SetDBStr_QuotesAndDoublesQuotesAndKeepsBackslashes()
         Assert.Equal("'it''s a b'", Str.setDBStr(New Str(" it's a b ")).Val)
-        Assert.Equal("'a\\b'", Str.setDBStr(New Str("a\b")).Val)
+        Assert.Equal("'C:\temp'", Str.setDBStr(New Str("C:\temp")).Val)
         Assert.Equal("'%ab%'", Str.setDBStr("%", New Str("ab"), "%").Val)
+        Assert.Equal({"'abc'", "' '"}, {Str.SetDBStrS(New Str("abc")).Val, Str.SetDBStrS(New Str("")).Val})
     End Sub
 
     <Fact>
@@ -25,6 +27,8 @@ Public Class UtilTests
         Assert.Equal(-1.3, Num.Round(-1.25, 1))
         Assert.Equal(1200.0, Num.Round(1234, -2))
         Assert.Equal(-3.0, Num.RoundDown(-3.7))
+        Assert.Equal({2.0, -3.0, 1200.0}, {Num.RoundDown(2.96), Num.RoundDown(-3.96), Num.RoundDown(1299, -2)})
+        Assert.Equal(1.23, Num.RoundDown(1.2399, 2), 10)
         Assert.Equal(1.3, Num.RoundUp(1.21, 1))
         Assert.Equal(-1.3, Num.RoundUp(-1.21, 1))
         Assert.Equal("0", Num.setDBNum(-0.0))
@@ -40,6 +44,9 @@ Public Class UtilTests
             Assert.True(CDates.ChkLEDate(New Str("190228")))
             Assert.False(CDates.ChkLEDate(New Str("190229")))
             Assert.True(CDates.EmdToYmd(New CDates()).IsSP())
+            Assert.Equal({"190131", "19/01/31", "1901", "19/01"}, {CDates.YmdToEmd(New CDates("20070131")).Val, CDates.YmdToEmd(New CDates("2007/01/31")).Val, CDates.YmToEm(New CDates("200701")).Val, CDates.YmToEm(New CDates("2007/01")).Val})
+            Assert.Equal("20070131", CDates.EmdToYmd(CDates.YmdToEmd(New CDates("20070131"))).Val)
+            Assert.Equal("19/01/31", CDates.EFmt(CDates.YmdToEmd(New CDates("20070131")), "").Val)
         Finally
             CDates.setWarekiDiff(iOld)
         End Try
