@@ -488,7 +488,7 @@ Public Class CSql
             Next
             v = v.Mid(2, -1)
             v = v.Left(v.Len - 2)
-            getSql.Add(v)
+            getSql.AddwithCr(v)
         ElseIf eInsMode = enum_InsMode.INSERTINTOSELECT Then
             Dim cl As Str = New Str
             Dim v As Str = New Str
@@ -675,9 +675,10 @@ Public Class CSqlParser
         Dim ii As Integer
         Dim oUpperSql As New Str(wsSql)
         Dim s As Str
-        Dim oSqlIgnoreQuoatation As New Str(wsSql)
-        ' Every clause string is cut from this upper-cased copy. Quoted literals in them come
-        ' out upper-cased too, including in the queries rebuilt below.
+        Dim oSqlIgnoreQuoatation As New Str(UCase(wsSql))
+        Dim oSql As New Str(wsSql)
+        ' Keywords are looked for in the upper-cased copies; every clause string is cut from the
+        ' caller's text at the same positions, so quoted literals keep their case.
         oUpperSql = oUpperSql.UCase
 
         ' ORDER, HAVING and GROUP are located by their last occurrence in the whole text. Each
@@ -685,20 +686,20 @@ Public Class CSqlParser
         ' next one's position so the widths still chain.
         intorder_by = oUpperSql.InStrRev("ORDER")
         If intorder_by > 0 Then
-            sOrderby = Str.TrimCRLF(oUpperSql.Mid(intorder_by))
+            sOrderby = Str.TrimCRLF(oSql.Mid(intorder_by))
         Else
             intorder_by = oUpperSql.Len + 1
         End If
         intHaving = oUpperSql.InStrRev("HAVING")
         If intHaving > 0 Then
-            sHaving = Str.TrimCRLF(oUpperSql.Mid(intHaving, intorder_by - intHaving))
+            sHaving = Str.TrimCRLF(oSql.Mid(intHaving, intorder_by - intHaving))
         Else
             intHaving = intorder_by
         End If
 
         intGroup_By = oUpperSql.InStrRev("GROUP")
         If intGroup_By > 0 Then
-            sGroupby = Str.TrimCRLF(oUpperSql.Mid(intGroup_By, intHaving - intGroup_By))
+            sGroupby = Str.TrimCRLF(oSql.Mid(intGroup_By, intHaving - intGroup_By))
         Else
             intGroup_By = intHaving
         End If
@@ -706,13 +707,13 @@ Public Class CSqlParser
         '---------------------
         '括弧内は無視
         '--------------------
-        regex = New System.Text.RegularExpressions.Regex("\(.*\)")
+        regex = New System.Text.RegularExpressions.Regex("\([^()]*\)")
         match = regex.Match(oSqlIgnoreQuoatation)
         While match.Success
-            ' Bracketed text is overwritten with spaces of the same length, so positions found
-            ' in this copy still index oUpperSql. WHERE and FROM inside brackets are therefore
-            ' skipped.
-            oSqlIgnoreQuoatation = System.Text.RegularExpressions.Regex.Replace(oSqlIgnoreQuoatation, regex.ToString, Str.StringsMake(" ", match.Length))
+            ' Each bracket pair, innermost first, is overwritten with spaces of its own length, so
+            ' positions found in this copy still index oUpperSql. WHERE and FROM inside brackets
+            ' are therefore skipped.
+            oSqlIgnoreQuoatation = regex.Replace(oSqlIgnoreQuoatation, Function(m) Str.StringsMake(" ", m.Length))
             match = regex.Match(oSqlIgnoreQuoatation)
 
         End While
@@ -725,7 +726,7 @@ Public Class CSqlParser
 
         intWhere = oSqlIgnoreQuoatation.InStrRev("WHERE")
         If intWhere > 0 Then
-            sWhere = Str.TrimCRLF(oUpperSql.Mid(intWhere, intGroup_By - intWhere))
+            sWhere = Str.TrimCRLF(oSql.Mid(intWhere, intGroup_By - intWhere))
         Else
             intWhere = intGroup_By
         End If
@@ -736,10 +737,10 @@ Public Class CSqlParser
             Clear()
             Return False
         End If
-        sFrom = Str.TrimCRLF(oUpperSql.Mid(intFrom, intWhere - intFrom))
+        sFrom = Str.TrimCRLF(oSql.Mid(intFrom, intWhere - intFrom))
 
-        sSelect = Str.TrimCRLF(oUpperSql.Left(intFrom - 1))
-        strSelect = New Str(sSelect)
+        sSelect = Str.TrimCRLF(oSql.Left(intFrom - 1))
+        strSelect = New Str(Str.TrimCRLF(oUpperSql.Left(intFrom - 1)))
         ' regex still holds the square-bracket pattern here. Masked parts keep their length so
         ' that comma positions stay valid.
         match = regex.Match(strSelect)
@@ -767,10 +768,10 @@ Public Class CSqlParser
 
             ' Text after AS becomes the column name and text before it becomes the expression.
             ' Without AS, the name is the part after the last dot.
-            i = s.InStr("AS")
+            i = s.InStrRev(" AS ")
             If i > 0 Then
-                c.ColumnName = s.Mid(i + 2).Trim
-                c.sSelectInside = s.Left(i - 1)
+                c.ColumnName = s.Mid(i + 4).Trim
+                c.sSelectInside = s.Left(i)
             Else
                 c.ColumnName = GetNoAliasColumnName(s)
                 c.sSelectInside = s
@@ -835,21 +836,25 @@ Public Class CSqlParser
         '表示長を求める
         '----------------
         co.Clear()
-        ' One max(length(...)) per column, run over all matching rows with no LIMIT, gives the
-        ' widest value as the display length. The trailing comma after the last item is cut
-        ' below.
+        ' One max(length(...)) per column of the statement's rows, with no LIMIT, gives the
+        ' widest value as the display length. Each value is taken as text (|| ''), so number
+        ' columns and aggregates have a length too. The trailing comma after the last item is
+        ' cut below.
         co.Add(New Str("SELECT"))
         For i = 0 To oCols.Count - 1
             c = oCols.Itembyindex(i)
 
-            co.Add(New Str("max(length(" + Str.TrimCRLF(c.sSelectInside) + ")) AS " + GetNoAliasColumnName(c.ColumnName) + ","))
+            co.Add(New Str("max(length(" + GetNoAliasColumnName(c.ColumnName) + " || '')) AS " + GetNoAliasColumnName(c.ColumnName) + ","))
         Next
         co.Val = Str.TrimCRLF(co)
         co.Val = co.Left(co.Len - 1) & vbCrLf
+        co.Add(New Str("FROM ("))
+        co.Add(sSelect)
         co.Add(sFrom)
         co.Add(sWhere)
         co.Add(sGroupby)
         co.Add(sHaving)
+        co.Add(New Str(") T"))
         co.Val = co.Replace("[WHERE]", "")
         If CApp.DB.GetRecord(co, IDB.enum_WithSchema.No) = True Then
             For i = 0 To oCols.Count - 1

@@ -471,7 +471,7 @@ Public Class CApp
         oPara.bNecessarySearch = False
         oPara.sSelectFrom = oP.sSelect & vbCrLf & oP.sFrom & vbCrLf
         oPara.sWhere = oP.sWhere
-        oPara.sOrder = oP.sGroupby & vbCrLf & oP.sHaving & vbCrLf
+        oPara.sOrder = oP.sGroupby & vbCrLf & oP.sHaving & vbCrLf & oP.sOrderby
         For ii As Integer = 0 To oP.Count - 1
             oPara.oLstWinCol.Add(oP(ii))
         Next

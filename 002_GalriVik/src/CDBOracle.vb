@@ -304,9 +304,8 @@ Public Class CDBOracle
         For i As Integer = 0 To reader.FieldCount - 1
             Dim oCol = New CDBOraCol
             oCol.ColumnName = reader.GetName(i)
-            ' A NULL column gets SetNull but is never added to p_oCols. ColsContainsColumn
-            ' then returns False for it, and Cols(index) positions no longer match reader
-            ' ordinals.
+            ' A NULL column is marked NULL and added like the others, so Cols(index) keeps the
+            ' reader's ordinals.
             If reader.IsDBNull(i) Then
                 oCol.SetNull()
             Else
@@ -336,8 +335,8 @@ Public Class CDBOracle
                             reader.GetOracleBFile(i)
                         oCol.BFile = New CDBOraBFile(oBfile)
                 End Select
-                p_oCols.Add(oCol.ColumnName, oCol)
             End If
+            p_oCols.Add(oCol.ColumnName, oCol)
         Next
 
     End Sub

@@ -225,8 +225,8 @@ Public Class CDBPostgreSQL
                         Case "numeric" : oCol.Num = reader.GetDecimal(iPtr)
                         Case "int4" : oCol.Num = reader.GetInt32(iPtr) '数量変換エラー回避
                         Case "int8" : oCol.Num = reader.GetInt64(iPtr)
-                        Case "Oracle.DataAccess.Types.OracleDate"
-                            oCol.DateYMDHMS = reader.GetDateTime(iPtr).ToString
+                        Case "date", "timestamp", "timestamptz"
+                            oCol.DateYMDHMS = reader.GetDateTime(iPtr).ToString("yyyy/MM/dd HH:mm:ss", System.Globalization.DateTimeFormatInfo.InvariantInfo)
                     End Select
 
                 End If

@@ -792,7 +792,7 @@ Public Class CTextBox
         oLw_p.bNecessarySearch = False
         oLw_p.sSelectFrom = oParser.sSelect & vbNewLine & oParser.sFrom & vbNewLine
         oLw_p.sWhere = oParser.sWhere
-        oLw_p.sOrder = oParser.sGroupby & vbNewLine & oParser.sHaving & vbNewLine
+        oLw_p.sOrder = oParser.sGroupby & vbNewLine & oParser.sHaving & vbNewLine & oParser.sOrderby
         oLw_p.oSearchItems = Me.oSearchItems
 
         For i As Integer = 0 To oParser.Count() - 1

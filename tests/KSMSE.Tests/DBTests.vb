@@ -37,13 +37,14 @@ Public Class DBTests
     <Theory, InlineData("PostgreSQL"), InlineData("Oracle")>
     Public Sub GetRecord_GivesTypedValuesAndNulls(ByVal sType As String)
         Dim oDB = Connect(sType)
-        Assert.True(oDB.GetRecord("SELECT 'abc'::varchar AS S, 12.5::numeric AS N, 7::int4 AS I, 8::int8 AS L, NULL::varchar AS Z"))
+        Assert.True(oDB.GetRecord("SELECT 'abc'::varchar AS S, 12.5::numeric AS N, 7::int4 AS I, 8::int8 AS L, NULL::varchar AS Z, '2026-01-02 03:04:05'::timestamp AS D"))
         Assert.Equal("abc", oDB("S").Str.Val)
         Assert.Equal(12.5, oDB("N").Num)
         Assert.Equal(7, oDB("I").iNum)
         Assert.Equal(8L, oDB("L").lNum)
-        Assert.Equal(4 + If(sType = "Oracle", 0, 1), oDB.ColsCount())
-        If sType = "PostgreSQL" Then Assert.Equal("", oDB("Z").Str.Val)
+        Assert.Equal(6, oDB.ColsCount())
+        Assert.Equal("", oDB("Z").Str.Val)
+        Assert.Equal("2026/01/02 03:04:05", oDB(5).getBufferVal)
         Assert.False(oDB.GetRecord("SELECT コード FROM 名称マスタ WHERE 分類 = 'T_NONE'"))
         oDB.Close()
     End Sub

@@ -7,7 +7,7 @@ Public Class FormTests
         Screen.Sql("INSERT INTO 担当マスタ VALUES ('100','11','山田太郎'),('200','21','佐藤花子'),('100','12','山本一郎')")
     End Sub
 
-    Private Const pC_sSelect As String = "SELECT 担当コード, 担当名 FROM 担当マスタ WHERE 所属コード = '100'"
+    Private Const pC_sSelect As String = "SELECT 担当コード, 担当名 FROM 担当マスタ WHERE 所属コード = '100' ORDER BY 担当コード DESC"
 
     Private Shared oSeen As New List(Of String)
 
@@ -30,7 +30,7 @@ Public Class FormTests
     Public Sub L8_SelectCD_ReturnsTheRowPickedByF12AndNothingAfterF8()
         PickRow(1)
         Dim oRow = CApp.SelectCD(pC_sSelect, "担当検索")
-        Assert.Equal(New HashSet(Of String) From {"山田太郎", "山本一郎"}, New HashSet(Of String)(oSeen))
+        Assert.Equal({"山本一郎", "山田太郎"}, oSeen.ToArray())
         Assert.NotNull(oRow)
         Assert.Contains(oRow("担当コード"), {"11", "12"})
         Assert.Equal(oSeen(1), oRow("担当名"))
@@ -49,6 +49,7 @@ Public Class FormTests
             Dim oButton = CType(oText.Controls.Find("txtTanto_SelectCDbtn", False)(0), Button)
             PickRow(1)
             oButton.PerformClick()
+            Assert.Equal({"山本一郎", "山田太郎"}, oSeen.ToArray())
             Assert.Equal(oSeen(1), Screen.Scalar("SELECT 担当名 FROM 担当マスタ WHERE 担当コード = '" & oText.Text & "'"))
         End Using
     End Sub

@@ -82,8 +82,10 @@ Public Class LibraryTests
         o = New CSql
         o.InitIns("担当マスタ", CSql.enum_InsMode.UPDATE)
         o.AddIns("担当名", "鈴木")
+        o.AddIns("担当コード", New Num(32))
         o.getSql()
         o.Add("WHERE 担当コード = '31'")
+        Assert.Contains("担当コード=32" & vbCrLf & "WHERE", o.Val)
         Assert.True(CApp.DB.Execute(o))
 
         o = New CSql
@@ -94,7 +96,7 @@ Public Class LibraryTests
         o.getSql()
         o.Add("WHERE 分類 = '所属コード' AND コード = '100'")
         Assert.True(CApp.DB.Execute(o))
-        Assert.Equal("100:11:山田太郎,100:99:総務部,200:21:佐藤花子,300:31:鈴木",
+        Assert.Equal("100:11:山田太郎,100:99:総務部,200:21:佐藤花子,300:32:鈴木",
             Screen.Scalar("SELECT string_agg(所属コード || ':' || 担当コード || ':' || 担当名, ',' ORDER BY 所属コード, 担当コード) FROM 担当マスタ"))
         Assert.True(New CSql("SELECT 1") = "SELECT 1")
     End Sub
@@ -123,5 +125,17 @@ Public Class LibraryTests
         Assert.Equal(3, o(1).iDispLength)
         Assert.Equal(IDBCol.enum_Zenkaku.Yes, o(1).eZenkaku)
         Assert.False(New CSqlParser("SELECT 1", CSqlParser.enum_WithSchema.No).bSuccess)
+    End Sub
+
+    <Fact>
+    Public Sub L5_CSqlParser_ReadsALowerCaseStatementWithBracketsANumberColumnAndItsLiteral()
+        Screen.Sql("DELETE FROM 名称マスタ WHERE 分類 = 't_low'")
+        Screen.Sql("INSERT INTO 名称マスタ VALUES ('t_low','10','x'),('t_low','2','y')")
+        Dim o As New CSqlParser("select basecd, count(*) as cnt from (select コード as basecd, 分類 from 名称マスタ) m where 分類 = 't_low' group by basecd having count(*) >= 1 order by basecd")
+        Assert.True(o.bSuccess)
+        Assert.Equal({"where 分類 = 't_low'", "having count(*) >= 1", "order by basecd"}, {o.sWhere.Val, o.sHaving.Val, o.sOrderby.Val})
+        Assert.Equal({"BASECD", "CNT"}, {o(0).ColumnName, o(1).ColumnName})
+        Assert.Equal({2, 1}, {o(0).iDispLength, o(1).iDispLength})
+        Assert.Empty(Screen.oDialogs)
     End Sub
 End Class
