@@ -300,8 +300,8 @@ Public Class CSeq
             End If
 
             ' A transaction is opened here only if none is active. When the caller already
-            ' holds one, the caller owns commit and rollback, and a failure below only sets
-            ' bHasErrors and returns "".
+            ' holds one, the caller owns commit and rollback. A failure below sets bHasErrors
+            ' only while its message is shown, as the DB classes do, and returns "".
             If woDB.GetTransactionStatus = IDB.enum_TransactionStatus.No Then
                 woDB.BeginTS()
                 bSuccessExecute = True
@@ -337,6 +337,7 @@ Public Class CSeq
 
                     woDB.bHasErrors = True
                     Call CMsg.Errors("連番の更新に失敗しました。[" + wsSeqSyubetu + "]")
+                    woDB.bHasErrors = False
                     GetSeq = ""
                     Exit Function
                 End If
@@ -353,6 +354,7 @@ Public Class CSeq
 
                     woDB.bHasErrors = True
                     Call CMsg.Errors("連番取得に失敗しました。[" + wsSeqSyubetu + "]")
+                    woDB.bHasErrors = False
                     GetSeq = ""
                     Exit Function
                 Else
@@ -372,6 +374,7 @@ Public Class CSeq
 
                         woDB.bHasErrors = True
                         Call CMsg.Errors("連番の追加に失敗しました。[" + wsSeqSyubetu + "]")
+                        woDB.bHasErrors = False
                         GetSeq = ""
                         Exit Function
                     End If

@@ -77,8 +77,8 @@ Public Class CApp
         Dim sFullName As String = ExeFullName()
         Dim iPos As Integer = InStrRev(sFullName, IO.Path.DirectorySeparatorChar)
         sName = New Str(sFullName)
-        sName.MidB(iPos + 1, -1)
-        sName.LeftB(InStr(sName.Val, ".") - 1)
+        sName = sName.Mid(iPos + 1, -1)
+        sName = sName.Left(InStr(sName.Val, ".") - 1)
         Return sName.Val
     End Function
 
@@ -325,10 +325,11 @@ Public Class CApp
                 End If
                 CApp.oLogDB = oLogDB
             End If
-        End If
 
-        oProperty.LoadDB()
-        p_sSessionID = CSeq.GetSeq("セッション番号", "", Nothing)
+            ' Client mode opens no database: it runs on the settings of sys.config alone.
+            oProperty.LoadDB()
+            p_sSessionID = CSeq.GetSeq("セッション番号", "", Nothing)
+        End If
         Return True
     End Function
     ''' <summary>

@@ -61,11 +61,12 @@ Public Class CEncry
         Dim cipher As [Byte]() = ms.ToArray()
 
 
-        Return Encoding.Unicode.GetString(cipher)
+        ' Base64: every cipher byte survives the round trip and the text sits in XML.
+        Return Convert.ToBase64String(cipher)
     End Function
     Shared Function Decode(ByVal wi_sSrc As String) As String
-        ' 文字列をバイト配列に変換
-        Dim plain As Byte() = Encoding.Unicode.GetBytes(wi_sSrc)
+        ' Base64 の文字列をバイト配列に変換
+        Dim plain As Byte() = Convert.FromBase64String(wi_sSrc)
 
         'TripleDESCryptoServiceProviderオブジェクトの作成
         Dim des As New TripleDESCryptoServiceProvider()

@@ -142,11 +142,14 @@ End Class
         Or CApp.eSystemID = CApp.enum_SystemID.JobServer Then
             Dim oObj As ILogService
 
-            If System.Runtime.Remoting.Channels.ChannelServices.RegisteredChannels.Length = 0 Then
-                Dim ipcChannel As New System.Runtime.Remoting.Channels.Ipc.IpcClientChannel
-                ' Mono's IPC channel (a Unix socket) cannot be secured, so security is asked for on .NET only.
-                System.Runtime.Remoting.Channels.ChannelServices.RegisterChannel(ipcChannel, Type.GetType("Mono.Runtime") Is Nothing)
-            End If
+            ' One thread at a time, so that messages sent together register the channel once.
+            SyncLock GetType(ILogService)
+                If System.Runtime.Remoting.Channels.ChannelServices.RegisteredChannels.Length = 0 Then
+                    Dim ipcChannel As New System.Runtime.Remoting.Channels.Ipc.IpcClientChannel
+                    ' Mono's IPC channel (a Unix socket) cannot be secured, so security is asked for on .NET only.
+                    System.Runtime.Remoting.Channels.ChannelServices.RegisterChannel(ipcChannel, Type.GetType("Mono.Runtime") Is Nothing)
+                End If
+            End SyncLock
 
             oObj = CType(Activator.GetObject( _
             GetType(ILogService), _
@@ -183,6 +186,7 @@ End Class
     Private Sub writeDB()
         'DB書き込みエラーが発生している場合、
         'DBへ書き込まない（ループ回避）
+        If IsNothing(CApp.oLogDB) Then Exit Sub
         If CApp.oLogDB.bHasErrors = True Then Exit Sub
 
         SyncLock CApp.oLogDB
@@ -193,8 +197,6 @@ End Class
             Dim wDate As New Str(CApp.oLogDB.getSysDate("YYYYMMDD"))
 
             Dim sSql As New Str
-
-            If IsNothing(CApp.oLogDB) Then Exit Sub
 
             Dim sSeq As String = CSeq.GetSeq("ログSEQ", "", CApp.oLogDB)
             If Str.IsSP(sSeq) Then
@@ -403,7 +405,7 @@ End Class
         Dim sCallStackWk As New Str
         Dim st As New StackTrace(1, True)
         For Each f As StackFrame In st.GetFrames()
-            sCallStackWk.Add(f.GetType.FullName & "(" & f.GetFileName() & "," & f.GetFileLineNumber() & ")=" & f.GetMethod.Name & vbCrLf)
+            sCallStackWk.Add(f.GetMethod.DeclaringType.FullName & "(" & f.GetFileName() & "," & f.GetFileLineNumber() & ")=" & f.GetMethod.Name & vbCrLf)
         Next
         Me.sCallStack = sCallStackWk
 

@@ -63,16 +63,11 @@ Public Class CSocket
         iRet = 0
 
         '生データ受信
-        iRet = oSocket.Receive(oBin, oBin.Length, Net.Sockets.SocketFlags.None)
-        oRet.Write(oBin, 0, iRet)
-        While oSocket.Available > 0
-            iRet = oSocket.Receive(oBin, oBin.Length, Net.Sockets.SocketFlags.None)
-            oRet.Write(oBin, 0, iRet)
-        End While
+        ReceiveWhole(oRet, oBin)
 
 
-        '解凍
-        oRet.Position = 0
+        '解凍（長さの 4 バイトの後から）
+        oRet.Position = 4
         Dim oDecpr As New MemoryStream
         oCpr = New Compression.GZipStream(oRet, Compression.CompressionMode.Decompress)
         ReDim oBin(pC_iBuffSize)
@@ -93,6 +88,22 @@ Public Class CSocket
 
         Return oDecpr
     End Function
+
+    '''<summary>
+    ''' 一つのオブジェクトを全部受信する：先頭 4 バイトの長さ（sendData が書く）と、その長さ分の圧縮データ。
+    ''' 次のオブジェクトのバイトは読まない。
+    '''</summary>
+    Protected Sub ReceiveWhole(ByVal oMemStr As MemoryStream, ByVal oBin() As Byte)
+        Dim iLen As Integer = 4
+        Dim iRet As Integer
+        Do
+            If iLen = 4 AndAlso oMemStr.Length >= 4 Then iLen += BitConverter.ToInt32(oMemStr.ToArray(), 0)
+            If oMemStr.Length >= iLen Then Exit Do
+            iRet = oSocket.Receive(oBin, CInt(Math.Min(oBin.Length, iLen - oMemStr.Length)), Net.Sockets.SocketFlags.None)
+            If iRet = 0 Then Exit Do
+            oMemStr.Write(oBin, 0, iRet)
+        Loop
+    End Sub
 
     Public Function getObjData() As CNetBaseCls
         Dim oStream As MemoryStream
@@ -154,7 +165,8 @@ Public Class CSocket
         oCpr.Close()
         oComprStr.Position = 0
 
-        '最後に送信
+        '最後に送信（受け手が全部を受け取れるよう、先に長さを 4 バイトで）
+        oSocket.Send(BitConverter.GetBytes(CInt(oComprStr.Length)))
         While True
             iRet = oComprStr.Read(oBuff, 0, oBuff.Length)
             If iRet = 0 Then Exit While '読み込みバイトデータがなくなったら抜ける
@@ -213,7 +225,7 @@ Public Class CSocket
         oSocket.BeginReceive( _
                   Me.oBuff, _
                   0, _
-                  Me.oBuff.Length, _
+                  4, _
                   Net.Sockets.SocketFlags.None, _
                   AddressOf ReadCallback, _
                   Me)
@@ -251,12 +263,9 @@ Public Class CSocket
         oMemStr = New MemoryStream()
         oMemStr.Write(oSock.oBuff, 0, bytesRead)
 
-        'データを全部取得する
-        While oSock.oSocket.Available > 0
-            bytesRead = oSock.oSocket.Receive(oSock.oBuff, oSock.oBuff.Length, Net.Sockets.SocketFlags.None)
-            oMemStr.Write(oSock.oBuff, 0, bytesRead)
-        End While
-        oMemStr.Position = 0
+        'データを全部取得する（長さの 4 バイトの後から解凍）
+        oSock.ReceiveWhole(oMemStr, oSock.oBuff)
+        oMemStr.Position = 4
 
         '解凍
         oComprStr = New MemoryStream()

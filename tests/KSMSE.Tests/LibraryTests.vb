@@ -21,16 +21,36 @@ Public Class LibraryTests
     End Sub
 
     <Fact>
+    Public Sub L1_ExeName_OfAProgramUnderAJapaneseFolder()
+        Dim sDir As String = IO.Path.Combine(IO.Path.GetTempPath(), "業務フォルダ_" & Guid.NewGuid().ToString("N"))
+        IO.Directory.CreateDirectory(sDir)
+        Dim sExe As String = IO.Path.Combine(sDir, "業務A.exe")
+        IO.File.Copy(GetType(Screen).Assembly.Location, sExe)
+        Dim oDomain As AppDomain = AppDomain.CreateDomain("jp", Nothing, New AppDomainSetup With {.ApplicationBase = AppDomain.CurrentDomain.BaseDirectory})
+        Try
+            oDomain.ExecuteAssembly(sExe)
+            oDomain.DoCallBack(AddressOf ExeNameIntoDomainData)
+            Assert.Equal("業務A", oDomain.GetData("ExeName"))
+        Finally
+            AppDomain.Unload(oDomain)
+        End Try
+    End Sub
+
+    Private Shared Sub ExeNameIntoDomainData()
+        AppDomain.CurrentDomain.SetData("ExeName", CApp.ExeName())
+    End Sub
+
+    <Fact>
     Public Sub L1_SysConfig_DecodesEncryptedValuesAndReportsAMissingFile()
         Dim sFile As String = IO.Path.Combine(IO.Path.GetTempPath(), "l1_sys.config")
         IO.File.WriteAllText(sFile, "<configuration><settings>" &
             "<setting name=""PLAIN""><value>abc</value></setting>" &
-            "<setting name=""SECRET"" encrypted=""yes""><value>" & Security.SecurityElement.Escape(CEncry.Encode("pw")) & "</value></setting>" &
+            "<setting name=""SECRET"" encrypted=""yes""><value>" & CEncry.Encode("ksmse") & "</value></setting>" &
             "</settings></configuration>")
         Dim o As New CProperty
         o.load(sFile)
         Assert.Equal("abc", o("PLAIN"))
-        Assert.Equal("pw", o("SECRET"))
+        Assert.Equal("ksmse", o("SECRET"))
         o.load(sFile & ".none")
         Assert.Contains(Screen.oDialogs, Function(s) s.Contains(".noneが存在しません。"))
         Assert.Equal("abc", o("PLAIN"))
@@ -65,9 +85,15 @@ Public Class LibraryTests
     End Sub
 
     <Fact>
-    Public Sub L4_GetSeq_WithoutDefinitionReportsAndGivesEmpty()
+    Public Sub L4_GetSeq_FailuresReportAndGiveEmpty_AndTheNextCallWorks()
         Assert.Equal("", CSeq.GetSeq("T_NODEF", "20260101"))
         Assert.Contains(Screen.oDialogs, Function(s) s.Contains("連番管理マスタに連番種別の定義"))
+        Screen.Sql("DELETE FROM 連番管理マスタ WHERE 連番種別 = 'T_SEQ'")
+        Screen.Sql("INSERT INTO 連番管理マスタ VALUES ('T_SEQ','00000000',NULL,2,1,99,NULL)")
+        Assert.Equal("", CSeq.GetSeq("T_SEQ", "202601011"))
+        Assert.Contains(Screen.oDialogs, Function(s) s.Contains("連番の追加に失敗しました"))
+        Assert.False(CApp.DB.bHasErrors)
+        Assert.Equal("01", CSeq.GetSeq("T_SEQ", "20260101"))
     End Sub
 
     <Fact>

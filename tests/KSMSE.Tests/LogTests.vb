@@ -58,18 +58,36 @@ Public Class LogTests
     Public Sub Messages_ReachTheLogServerOverSocketAndIpc()
         Dim sDirect As String = "direct " & Guid.NewGuid().ToString()
         Dim sServer As String = "server " & Guid.NewGuid().ToString()
+        Dim sClient As String = "client " & Guid.NewGuid().ToString()
         Using oProc As Process = StartLogServer()
             Try
                 CMsg.Warning(sDirect)
                 Assert.Equal("DirectClient:Warning", LogRow(sDirect))
 
+                For Each oChannel In Runtime.Remoting.Channels.ChannelServices.RegisteredChannels
+                    Runtime.Remoting.Channels.ChannelServices.UnregisterChannel(oChannel)
+                Next
                 CApp.eSystemID = CApp.enum_SystemID.Server
                 Try
                     Call New CNetLog(CNetLog.enum_LogLevel.Error_enum, sServer).SendLog_thread()
+                    CMsg.Info(sServer & " 1")
+                    CMsg.Info(sServer & " 2")
+                    Assert.Equal({"Server:Info", "Server:Info"}, {LogRow(sServer & " 1"), LogRow(sServer & " 2")})
                 Finally
                     CApp.eSystemID = CApp.enum_SystemID.DirectClient
                 End Try
                 Assert.Equal("Server:Error_enum", LogRow(sServer))
+
+                Dim oDB As IDB = CApp.DB, oLog As IDB = CApp.oLogDB, oProp = CApp.oProperty
+                Try
+                    CApp.DB = Nothing : CApp.oLogDB = Nothing
+                    Assert.True(CApp.Init(CApp.enum_SystemID.Client))
+                    Assert.Equal("ksmse", CApp.oProperty("DBSERVICE"))
+                    CMsg.Warning(sClient)
+                Finally
+                    CApp.DB = oDB : CApp.oLogDB = oLog : CApp.eSystemID = CApp.enum_SystemID.DirectClient : CApp.oProperty = oProp
+                End Try
+                Assert.Equal("Client:Warning", LogRow(sClient))
                 Dim sText As String = LogFile(IO.Path.GetDirectoryName(oProc.StartInfo.Arguments))
                 Assert.Contains(",Warning," & sDirect & ",", sText)
                 Assert.Contains(",Error_enum," & sServer & ",", sText)
@@ -95,19 +113,42 @@ Public Class LogTests
         End Try
         Assert.Equal("LogServer:Info", LogRow(sMsg))
         Assert.Contains(",Info," & sMsg & ",", LogFile(CApp.ExePath()))
+        Assert.StartsWith("KSMSE.Tests.LogTests(", Screen.Scalar("SELECT コールスタック FROM ログ WHERE メッセージ = '" & sMsg & "'"))
+
+        CApp.eSystemID = CApp.enum_SystemID.LogServer
+        CApp.oLogDB = Nothing
+        Try
+            Call New CNetLog(CNetLog.enum_LogLevel.Info, sMsg & " no DB").SendLog_thread()
+        Finally
+            CApp.eSystemID = CApp.enum_SystemID.DirectClient
+            CApp.oLogDB = oLogDB
+        End Try
+        Assert.Contains(",Info," & sMsg & " no DB,", LogFile(CApp.ExePath()))
     End Sub
 
     <Fact>
     Public Sub CSocket_SendsAndReceivesObjectsBothWays()
+        Dim oTable As New DataTable
+        oTable.Columns.Add("コード")
+        oTable.Columns.Add("名称")
+        For i As Integer = 1 To 10000
+            oTable.Rows.Add(i.ToString(), "名称" & Guid.NewGuid().ToString())
+        Next
         Dim oListener As New CSocket
         oListener.Listen(50199)
         Dim oClient As New CSocket
         oClient.connect("localhost", 50199)
-        oClient.sendData(New CNetBaseCls With {.sServiceID = CNetBaseCls.enum_NetServiceID.Job, .oData = "一つ目"})
         Dim oServer As CSocket = oListener.Accept()
+        Dim oSend = Tasks.Task.Run(Sub()
+                                       oClient.sendData(New CNetBaseCls With {.sServiceID = CNetBaseCls.enum_NetServiceID.GetDBDataRcv, .oData = New CNetGetDBDataRcv With {.oData = {oTable}}})
+                                       oClient.sendData(New CNetBaseCls With {.sServiceID = CNetBaseCls.enum_NetServiceID.Job, .oData = "一つ目"})
+                                   End Sub)
         Dim oGot As CNetBaseCls = oServer.getObjData()
+        Assert.Equal(10000, CType(oGot.oData, CNetGetDBDataRcv).oData(0).Rows.Count)
+        oGot = oServer.getObjData()
         Assert.Equal(CNetBaseCls.enum_NetServiceID.Job, oGot.sServiceID)
         Assert.Equal("一つ目", oGot.oData)
+        Assert.True(oSend.Wait(5000))
 
         Dim oDone As New ManualResetEvent(False)
         Dim oAsync As Object = Nothing
@@ -115,9 +156,9 @@ Public Class LogTests
                                  oAsync = o
                                  oDone.Set()
                              End Sub)
-        oClient.sendData(New CNetBaseCls With {.sServiceID = CNetBaseCls.enum_NetServiceID.Log, .oData = "二つ目"})
+        oClient.sendData(New CNetBaseCls With {.sServiceID = CNetBaseCls.enum_NetServiceID.Log, .oData = oTable})
         Assert.True(oDone.WaitOne(5000))
-        Assert.Equal("二つ目", CType(oAsync, CNetBaseCls).oData)
+        Assert.Equal(oTable.Rows(9999)("名称"), CType(CType(oAsync, CNetBaseCls).oData, DataTable).Rows(9999)("名称"))
         oClient.Close()
         oServer.Close()
         oListener.Close()

@@ -86,6 +86,7 @@ Public Class UtilTests
         Dim sEnc As String = CEncry.Encode("パスワードpwd123")
         Assert.NotEqual("パスワードpwd123", sEnc)
         Assert.Equal("パスワードpwd123", CEncry.Decode(sEnc))
+        Assert.Equal({"ksmse", "x"}, {CEncry.Decode(CEncry.Encode("ksmse")), CEncry.Decode(CEncry.Encode("x"))})
     End Sub
 
     <Fact>
