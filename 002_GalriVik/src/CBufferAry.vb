@@ -61,10 +61,9 @@ Public Class CBufferAry
             End If
         End Set
     End Property
-    Private Sub addrow()
-        ' addrow treats iRowCnt as the last row index: after Clear it is -1, so the first added
-        ' row gets index 0.
-        Dim i As Integer = iRowCnt + 1
+    Friend Sub addrow()
+        ' iRowCnt is the row count: after Clear it is 0, so the first added row gets index 0.
+        Dim i As Integer = iRowCnt
         iRowCnt = iRowCnt + 1
         Dim oRow As DataRow = oDt.NewRow
         For Each oCol As CColAry In Me.oCol
@@ -133,10 +132,10 @@ Public Class CBufferAry
             CColAry.Clear()
         Next
         MyBase.Clear()
-        ' -1 marks an empty buffer: addrow then starts at index 0, and getDataTable's loop to
-        ' iRowCnt adds no rows.
-        iRowCnt = -1
+        ' 0 rows: addrow then starts at index 0, and getDataTable adds no rows.
+        iRowCnt = 0
         oDeleteIndex.Clear()
+        p_oDeletedDt = Nothing
     End Sub
     Sub BuffToScn(ByVal iCtlIndex As Integer, ByVal iBuffIndex As Integer)
         Dim CColAry As CColAry
@@ -265,7 +264,7 @@ Public Class CBufferAry
             End Select
         Next
         Dim i As Integer
-        For i = 0 To iRowCnt
+        For i = 0 To iRowCnt - 1
             Dim oRowTmp As DataRow = oTableTmp.NewRow
             For Each oC In oCol
                 oRowTmp.Item(oC.sName) = oC.sBufferVal(i)
@@ -290,8 +289,11 @@ Public Class CBufferAry
         For i As Integer = 0 To iRowCnt - 1
             Dim ORw As DataRow = oTB.Rows(i)
             For Each oCola As CColAry In Me.oCol
-                If Not Str.IsSP(oCola.sDBColName) Then
+                If Not Str.IsSP(oCola.sDBColName) AndAlso oTB.Columns.Contains(oCola.sDBColName) Then
                     oCola.sBufferVal(i) = ORw.Item(oCola.sDBColName).ToString
+                ElseIf oTB.Columns.Contains(oCola.sName) Then
+                    ' A table from getDataTable (a sorted list) names its columns as the buffer does.
+                    oCola.sBufferVal(i) = ORw.Item(oCola.sName).ToString
                 Else
                     ' Columns without a DB name have no source in the result, so they are blanked.
                     oCola.sBufferVal(i) = ""
@@ -352,7 +354,8 @@ Public Class CBufferAry
             odbDataAdapter = CApp.DB.getDataAdapter(Me.sSql)
             odbBuilder = CApp.DB.getSqlCommandBuilder(odbDataAdapter)
             ' The adapter picks the insert, update or delete command for each row from its
-            ' RowState.
+            ' RowState. Rows removed in BufferDelete mode are deleted first.
+            If Not IsNothing(p_oDeletedDt) Then odbDataAdapter.Update(p_oDeletedDt) : p_oDeletedDt = Nothing
             odbDataAdapter.Update(Me.oDt)
             ' Indices in oDeleteIndex refer to rows as they were before the update, so they are
             ' dropped once saved.
@@ -472,6 +475,7 @@ Public Class CBufferAry
             Next
             ocmd.CommandText = oInsUpdSql.getSql
             oD.InsertCommand = ocmd
+            If Not IsNothing(p_oDeletedDt) Then oD.Update(p_oDeletedDt) : p_oDeletedDt = Nothing
             oD.Update(Me.oDt)
             ' Indices in oDeleteIndex refer to rows as they were before the update, so they are
             ' dropped once saved.
@@ -500,8 +504,17 @@ Public Class CBufferAry
         End If
         '-----------------------------
         'データテーブルからの削除と同時に削除
-        oDt.Rows(iLLine).Delete()
+        ' The row leaves oDt too, so buffer row n and oDt row n stay paired. A row read from the DB
+        ' is kept, deleted, in p_oDeletedDt, and Update deletes it from the table.
+        If IsNothing(p_oDeletedDt) Then p_oDeletedDt = oDt.Clone()
+        If oDt.Rows(iLLine).RowState <> DataRowState.Added Then
+            p_oDeletedDt.ImportRow(oDt.Rows(iLLine))
+            p_oDeletedDt.Rows(p_oDeletedDt.Rows.Count - 1).Delete()
+        End If
+        oDt.Rows.RemoveAt(iLLine)
     End Sub
+    '付随:BufferDelete
+    Private p_oDeletedDt As DataTable
     Function DeleteMark(ByVal wiLline As Integer) As Boolean
         '削除されている場合、削除フラグを下ろす
         If Me.eDeleteMode = enum_DelteMode.BufferDelete Then Return False

@@ -444,7 +444,8 @@ Public Class CComboBox
         p_oItem(li_Idx).code = wi_sCode
         p_oItem(li_Idx).name = wi_sName
 
-        If wi_eWithCdFlg = enum_WithCDflg.Yes Then
+        ' The blank entry stays blank, so IsSP sees it as no choice.
+        If wi_eWithCdFlg = enum_WithCDflg.Yes AndAlso Not Str.IsSP(wi_sCode & wi_sName) Then
             ' CodeCheck splits this form back at the first colon, so a code that holds a colon
             ' comes back cut short there.
             MyBase.Items.Add(wi_sCode & ":" & wi_sName)

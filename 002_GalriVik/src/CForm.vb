@@ -682,6 +682,8 @@ here:
     Public Sub EnableFKButton(ByRef sSrc As String)
         Dim iCnt As Short
         For iCnt = 1 To 12
+            ' A key without its button on the form is skipped, as setFK does.
+            If IsNothing(Me.oCmdF(iCnt)) Then Continue For
             ' One mask character per key, from F1 to F12. Only "1" enables a key; any other
             ' character, or a mask shorter than 12, disables it. For example, "110000000001"
             ' enables F1, F2 and F12.

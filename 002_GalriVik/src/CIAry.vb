@@ -627,7 +627,7 @@ Public Class CIAry
         If Me.eInputMode <> CIAry.enum_InputMode.ReadOnly_enum Then
             ' The first registered check function ID picks the command button that receives focus
             ' whenever validation has to be forced.
-            If Me.oFrm.oESkip.iCheckFuncIDs.Count - 1 = 0 Then
+            If Me.oFrm.oESkip.iCheckFuncIDs.Count = 0 Then
                 wstr = "チェック用コマンドボタンのIDが登録されていないため、チェック用コントロールを設定できません。"
                 CMsg.Critical(wstr)
                 Return False
@@ -971,6 +971,7 @@ Public Class CIAry
         Dim wdt2 As New DataTable
         wdt2 = wDV.ToTable
         Me.oBuffer.setDataTable(wdt2)
+        Me.ReDisp()
 
 
     End Sub
@@ -1143,6 +1144,8 @@ Public Class CIAry
                 Else
                     Me.oBuffer.RedimBuff(win)
                 End If
+                ' The new row goes into the buffer and its DataTable together, row numbers or not.
+                Me.oBuffer.addrow()
                 If Me.eMakeRowTitle = CIAry.enum_MakeRowTitle.Yes Then
                     ' Row numbers are 1-based: buffer index 0 shows as 1. Read numbers rows the
                     ' same way.
@@ -1380,7 +1383,7 @@ OnGotLine:
         iBuffMax = Me.oBuffer.getMaxBuff
         ' Scans backwards for the last row that passes evt_ValidBuff. wi ends at -1 when no row is
         ' valid, and that case blanks every screen line.
-        For wi = iBuffMax To 0 Step -1
+        For wi = iBuffMax - 1 To 0 Step -1
             If Me.oBuffer.ValidBuff(wi) Then
                 Exit For
             End If
@@ -1676,7 +1679,7 @@ OnGotLine:
         ' the row number colour follows the state that DeleteMark returns.
         If Me.oBuffer.eDeleteMode = CBufferAry.enum_DelteMode.BufferDelete Then
             iBuffMax = Me.oBuffer.getMaxBuff
-            If Me.iCurScreenLine + Me.iCurDspTopLine > iBuffMax Then
+            If Me.iCurScreenLine + Me.iCurDspTopLine >= iBuffMax Then
                 Exit Sub
             End If
 
@@ -1684,6 +1687,13 @@ OnGotLine:
             ' buffer index, while evt_DeleteLineMark gets a screen line.
             Me.OnDeleteData(Me.getLLine_ScnCurLine)
             Me.oBuffer.DeleteData(Me.getLLine_ScnCurLine)
+            ' The rows below move up: they are numbered again and the page is shown again.
+            If Me.eMakeRowTitle = CIAry.enum_MakeRowTitle.Yes Then
+                For wi As Integer = 0 To Me.oBuffer.getMaxBuff - 1
+                    Me.oBuffer.item(Me.pC_iRowTitleColID, wi) = wi + 1
+                Next
+            End If
+            Me.ReDisp()
         Else
             Me.OnDeleteLineMark(Me.iCurScreenLine)
 

@@ -26,7 +26,7 @@ Public Class CLabel
     Private p_oContainer As ContainerControl
     Private p_oLine As Label
     Private p_bSortable As Boolean
-    Private p_eSortOrder As enum_SortOrder
+    Private p_eSortOrder As enum_SortOrder = enum_SortOrder.None
 
     Event evt_SizeChange(ByVal sender As CLabel)
     Event evt_SortOrderChanged(ByVal sender As CLabel)
@@ -324,9 +324,9 @@ Public Class CLabel
     End Sub
 
     Protected Overrides Sub OnClick(ByVal e As System.EventArgs)
-        ' The sort order advances only while bSizeChangeFlg is True; otherwise the click goes
-        ' straight to the base handler.
-        If bSizeChangeFlg = False Then MyBase.OnClick(e) : Exit Sub
+        ' A click at the end of a resize drag (Click comes before MouseUp, while bSizeChangeFlg is
+        ' still True) goes straight to the base handler; any other click advances the sort order.
+        If bSizeChangeFlg = True Then MyBase.OnClick(e) : Exit Sub
 
         ' evt_SortOrderChanging fires before the change and evt_SortOrderChanged after it. The
         ' cycle runs None, Asc, Desc and back to None.

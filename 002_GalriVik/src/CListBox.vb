@@ -140,6 +140,7 @@ Public Class CListBox
 
     Public Overrides Property Text() As String
         Get
+            If Me.SelectedIndex = -1 Then Return ""
             Return Me.Items(Me.SelectedIndex)
         End Get
         Set(ByVal value As String)

@@ -62,6 +62,9 @@ Public Class CRadioGrp
   End Property
 
   Public Sub Clear() Implements IBaseCtl.Clear
+    For Each ctrl As System.Windows.Forms.Control In Me.Controls
+      If TypeOf ctrl Is CRadioButton Then CType(ctrl, CRadioButton).Checked = False
+    Next
   End Sub
 
   ''' <summary>コントロールの論理名（実行SQL時使用）を取得・設定します。</summary>

@@ -47,6 +47,9 @@ Public Class FormTests
             oFrm.Show()
             Application.DoEvents()
             Dim oButton = CType(oText.Controls.Find("txtTanto_SelectCDbtn", False)(0), Button)
+            Using g = oButton.CreateGraphics()
+                Assert.False(oButton.Region.IsEmpty(g))
+            End Using
             PickRow(1)
             oButton.PerformClick()
             Assert.Equal({"山本一郎", "山田太郎"}, oSeen.ToArray())
@@ -152,6 +155,89 @@ Public Class FormTests
         End Using
     End Sub
 
+    '''<summary>明細一覧の画面：所属コード・担当コード・担当名の列と、検証する F6 ボタン一つだけの CForm に、担当マスタを読んだ CIAry</summary>
+    Private Shared Function ListForm(ByVal eRowTitle As CIAry.enum_MakeRowTitle, ByVal eDelete As CBufferAry.enum_DelteMode, ByRef oAry As CIAry, ByRef oTitles As CLabel()) As CForm
+        Dim oFrm As New CForm With {.Width = 500, .Height = 400}
+        Dim oPanel As New Panel With {.Width = 420, .Height = 200}
+        Dim oPrm As New CIAry_Parameters With {.eColEnum = GetType(eCol), .eInputMode = CIAry.enum_InputMode.AddNewRow, .eMakeRowTitle = eRowTitle,
+            .eDeleteMode = eDelete, .eUpdateMode = CIForm.enum_UpdateMode.SingleTable, .sUpdateTableName = "担当マスタ"}
+        oTitles = New CLabel(2) {}
+        For i As Integer = 0 To 2
+            oTitles(i) = New CLabel With {.Name = "lbl" & i, .Left = 40 + i * 110, .Width = 110, .Height = 20}
+            Dim oText As New CTextBox With {.Name = "txt" & i, .Left = 40 + i * 110, .Top = 20, .Width = 110, .eType = enum_CBaseCtl_StrType.All}
+            oPanel.Controls.AddRange({oTitles(i), oText})
+            oPrm.Add(i, oTitles(i), oText, {"所属コード", "担当コード", "担当名"}(i), If(i < 2, CCol.enum_DBAttribute.DBPrimaryKey, CCol.enum_DBAttribute.DBUpdateable))
+        Next
+        Dim oF6 As New CButton With {.iID = 6, .Top = 300}
+        oFrm.Controls.AddRange({oPanel, oF6})
+        oFrm.Show()
+        oFrm.ActiveControl = oF6
+        oAry = New CIAry
+        Assert.True(oAry.Init(oPrm))
+        oAry.Read("SELECT * FROM 担当マスタ ORDER BY 所属コード, 担当コード")
+        oAry.bProcessFlg = True
+        oAry.Disp(0, True)
+        Return oFrm
+    End Function
+
+    Private Shared Function Codes(ByVal oAry As CIAry) As String()
+        Return Enumerable.Range(0, oAry.Count).Select(Function(i) oAry(eCol.TantoCD, i).Val).ToArray()
+    End Function
+
+    Private Shared Function Rows() As String
+        Return Screen.Scalar("SELECT string_agg(所属コード || ':' || 担当コード, ',' ORDER BY 所属コード, 担当コード) FROM 担当マスタ")
+    End Function
+
+    <Fact>
+    Public Sub L9_CIAry_OnAFormWithOneFKey_AddsARowWithoutRowNumbers()
+        Dim oAry As CIAry = Nothing, oTitles As CLabel() = Nothing
+        Using oFrm = ListForm(CIAry.enum_MakeRowTitle.No, CBufferAry.enum_DelteMode.DeleteMark, oAry, oTitles)
+            oFrm.EnableFKButton("000001000000")
+            Assert.True(oFrm.oCmdF(6).Enabled)
+            Assert.Equal(3, oAry.oBuffer.getDataTable().Rows.Count)
+            For Each i In {eCol.SyozokuCD, eCol.TantoCD, eCol.TantoName}
+                Dim oCtl = CType(oAry.oCtlAry(i)(3), Control)
+                oCtl.Focus()
+                Application.DoEvents()
+                oCtl.Text = {"300", "31", "鈴木"}(i)
+                Screen.Key(oFrm, Keys.Enter)
+            Next
+            Assert.True(oAry.Update())
+            Assert.Equal("100:11,100:12,200:21,300:31", Rows())
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub L9_CIAry_BufferDelete_TakesTheRowOffTheScreenAndUpdateDeletesIt()
+        Dim oAry As CIAry = Nothing, oTitles As CLabel() = Nothing
+        Using oFrm = ListForm(CIAry.enum_MakeRowTitle.Yes, CBufferAry.enum_DelteMode.BufferDelete, oAry, oTitles)
+            CType(oAry.oCtlAry(eCol.TantoCD)(1), Control).Focus()
+            Application.DoEvents()
+            oAry.Delete()
+            Assert.Equal({"21", "2"}, {CType(oAry.oCtlAry(eCol.TantoCD)(1), Control).Text, CType(oAry.oCol.Itembyindex(0)(1), Control).Text})
+            Assert.Equal("", CType(oAry.oCtlAry(eCol.TantoCD)(2), Control).Text)
+            CType(oAry.oCtlAry(eCol.TantoName)(0), Control).Focus()
+            Application.DoEvents()
+            Assert.True(oAry.Update())
+            Assert.Equal("100:11,200:21", Rows())
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub L9_CIAry_ATitleClickedSortsUpThenDownThenBackToTheOrderRead()
+        Screen.Sql("UPDATE 担当マスタ SET 担当名 = CASE 担当コード WHEN '11' THEN 'c' WHEN '12' THEN 'a' ELSE 'b' END")
+        Dim oAry As CIAry = Nothing, oTitles As CLabel() = Nothing
+        Using oFrm = ListForm(CIAry.enum_MakeRowTitle.Yes, CBufferAry.enum_DelteMode.DeleteMark, oAry, oTitles)
+            oTitles(eCol.TantoName).bSortable = True
+            Dim oSeen As New List(Of String)
+            For i As Integer = 1 To 3
+                GetType(Control).GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(oTitles(eCol.TantoName), {EventArgs.Empty})
+                oSeen.Add(String.Join(",", Codes(oAry)) & "/" & CType(oAry.oCtlAry(eCol.TantoCD)(0), Control).Text)
+            Next
+            Assert.Equal({"12,21,11/12", "11,21,12/11", "11,12,21/11"}, oSeen.ToArray())
+        End Using
+    End Sub
+
     <Fact>
     Public Sub L9_Formatters_CutNumbersToTheFormatAndSplitDates()
         Assert.Equal("345.67", CForm.CtlFormatNumber("12345.678", New Str("###.##")))
@@ -201,10 +287,10 @@ Public Class FormTests
             Next
             Assert.Equal(oValues.Values.ToArray(), oValues.Keys.Select(Function(c) c.sBufferValue.Val).ToArray())
             Assert.Equal("200:営業部", oCombo.Text)
-            For Each c In {oCheck, oCombo, oLink}
+            For Each c In {oCheck, oCombo, oLink, oList, oGrp}
                 CType(c, IBaseCtl).Clear()
             Next
-            Assert.Equal({"0", "", ""}, {oCheck.sBufferValue.Val, oCombo.sBufferValue.Val, oLink.sBufferValue.Val})
+            Assert.Equal({"0", "", "", "", ""}, {oCheck.sBufferValue.Val, oCombo.sBufferValue.Val, oLink.sBufferValue.Val, oList.sBufferValue.Val, oGrp.sBufferValue.Val})
 
             Dim oBar As New CPgBar
             oFrm.Controls.Add(oBar)

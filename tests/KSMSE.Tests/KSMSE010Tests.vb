@@ -85,6 +85,10 @@ Public Class KSMSE010Tests
             oSyozoku.SelectedIndex = oSyozoku.Items.Cast(Of Object).ToList().FindIndex(Function(o) o.ToString().StartsWith("200"))
             Screen.Key(oFrm, Keys.F3)
             Assert.Equal({"21"}, Listed(oFrm))
+
+            oSyozoku.SelectedIndex = 0
+            Screen.Key(oFrm, Keys.F3)
+            Assert.Equal({"11", "12", "21"}, Listed(oFrm))
         End Using
     End Sub
 
