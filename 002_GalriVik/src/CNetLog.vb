@@ -307,7 +307,10 @@ End Class
         csv = Str.DelCRLF(csv)
         csv &= vbCrLf
 
-        My.Computer.FileSystem.WriteAllText(sPath, csv, True)
+        ' One entry at a time, so that entries written together each reach the file.
+        SyncLock GetType(CNetLog)
+            My.Computer.FileSystem.WriteAllText(sPath, csv, True)
+        End SyncLock
 
     End Sub
 

@@ -117,13 +117,20 @@ Public Class LogTests
 
         CApp.eSystemID = CApp.enum_SystemID.LogServer
         CApp.oLogDB = Nothing
+        Dim oStart As New Barrier(20)
         Try
-            Call New CNetLog(CNetLog.enum_LogLevel.Info, sMsg & " no DB").SendLog_thread()
+            Tasks.Task.WaitAll(Enumerable.Range(1, 20).Select(Function(i) Tasks.Task.Factory.StartNew(
+                Sub()
+                    oStart.SignalAndWait()
+                    Call New CNetLog(CNetLog.enum_LogLevel.Info, sMsg & " no DB " & i).SendLog_thread()
+                End Sub, Tasks.TaskCreationOptions.LongRunning)).ToArray())
         Finally
             CApp.eSystemID = CApp.enum_SystemID.DirectClient
             CApp.oLogDB = oLogDB
         End Try
-        Assert.Contains(",Info," & sMsg & " no DB,", LogFile(CApp.ExePath()))
+        For i As Integer = 1 To 20
+            Assert.Contains(",Info," & sMsg & " no DB " & i & ",", LogFile(CApp.ExePath()))
+        Next
     End Sub
 
     <Fact>
