@@ -704,10 +704,21 @@ Public Class CExcel
                 oSql.Val = oSql.Replace("[WHERE]", " AND " & oP.sWhere).Val
             End If
             Dim dtDetail As New CDatatable(CStr(oSql), CDatatable.enum_GetSchema.No)
-            ' The page count is the rows over the lines of a page: 7 rows of 2 lines give 4 pages.
+            ' The page count is the pages that the loop below starts: a new one when the lines of a
+            ' page are full or the break key changes. 7 rows of 2 lines give 4 pages; 3 rows of key A
+            ' and 1 of key B give 3.
             If Not Str.IsSP(oSectionDef.sPageNoLoc) Then oP.lMaxRecCount = dtDetail.Rows.Count
             If oP.lMaxRecCount > 0 And oSectionDef.iPageDetailLines <> -1 Then
-                iMaxPageNum = CInt(Num.RoundUp(oP.lMaxRecCount / oSectionDef.iPageDetailLines, 0))
+                Dim iLines As Integer = oSectionDef.iPageDetailLines
+                Dim sKey As String = Nothing
+                For Each oRow As DataRow In dtDetail.Rows
+                    If iLines = oSectionDef.iPageDetailLines Or sKey <> GetBreakKey(oRow, oSectionDef.sBreakKeys) Then
+                        iMaxPageNum += 1
+                        iLines = 0
+                        sKey = GetBreakKey(oRow, oSectionDef.sBreakKeys)
+                    End If
+                    iLines += 1
+                Next
             End If
 
             ' Counts detail rows on the current page, starting at 1.

@@ -20,8 +20,8 @@ Public Class ExcelTests
         Next
     End Sub
 
-    '''<summary>明細（PORT、1 ページ 2 行、ページ番号つき）と所属（LAND）の 2 セクションのテンプレート</summary>
-    Private Function Template() As String
+    '''<summary>明細（PORT、1 ページ 2 行、ページ番号つき、改ページキー wsBreakKeys）と所属（LAND）の 2 セクションのテンプレート</summary>
+    Private Function Template(Optional ByVal wsBreakKeys As String = "") As String
         Dim sFile As String = IO.Path.Combine(p_sDir, "template.xlsx")
         Using oBook As New XLWorkbook
             Dim oForm = oBook.AddWorksheet("帳票")
@@ -29,7 +29,7 @@ Public Class ExcelTests
             oForm.Cell("A2").Value = "コード"
             oForm.Cell("A2").Style.Font.Bold = True
             Rows(oBook.AddWorksheet("セクション定義"),
-                 {"明細", "A3", "", "PORT", "2", "", "D1", "[PAGENUM]/[MAXPAGE]頁", "A1:D4", "", "", "", "SELECT 担当コード, 担当名 FROM 担当マスタ WHERE 1 = 1 [WHERE] ORDER BY 担当コード"},
+                 {"明細", "A3", "", "PORT", "2", wsBreakKeys, "D1", "[PAGENUM]/[MAXPAGE]頁", "A1:D4", "", "", "", "SELECT 所属コード, 担当コード, 担当名 FROM 担当マスタ WHERE 1 = 1 [WHERE] ORDER BY 所属コード, 担当コード"},
                  {"所属", "F1", "", "LAND", "", "", "", "", "", "", "", "", "SELECT コード, 名称 FROM 名称マスタ WHERE 分類 = '所属コード' [WHERE] ORDER BY コード"})
             Rows(oBook.AddWorksheet("項目定義"),
                  {"明細", "コード", "担当コード", "A3", "", "", "A2"},
@@ -68,7 +68,7 @@ Public Class ExcelTests
     End Sub
 
     <Fact>
-    Public Sub L10_FormatSlit_OnePageReport_AndAMissingTemplateIsRefused()
+    Public Sub L10_FormatSlit_OnePageReport_BreakKeyPagesInTheTotal_AndAMissingTemplateIsRefused()
         Dim sOut As String = IO.Path.Combine(p_sDir, "one.xlsx")
         Dim o As New CExcel
         Assert.True(o.Init())
@@ -76,6 +76,15 @@ Public Class ExcelTests
         Assert.True(o.FormatSlit(Template(), sOut))
         Using oBook As New XLWorkbook(sOut)
             Assert.Equal("1/1頁", oBook.Worksheet("帳票_Formated").Cell("D1").GetString())
+        End Using
+        ' 所属 100 の 3 行で 2 ページ、200 の 1 行で改ページして 3 ページ目（行数割りなら 2）
+        Screen.Sql("INSERT INTO 担当マスタ VALUES ('100','13','x')")
+        Dim sBreak As String = IO.Path.Combine(p_sDir, "break.xlsx")
+        Assert.True(New CExcel().FormatSlit(Template("所属コード"), sBreak))
+        Using oBook As New XLWorkbook(sBreak)
+            Dim oSheet = oBook.Worksheet("帳票_Formated")
+            Assert.Equal({"13", "21"}, {oSheet.Cell("A7").GetString(), oSheet.Cell("A11").GetString()})
+            Assert.Equal({"1/3頁", "2/3頁", "3/3頁"}, {oSheet.Cell("D1").GetString(), oSheet.Cell("D5").GetString(), oSheet.Cell("D9").GetString()})
         End Using
         Assert.False(New CExcel().FormatSlit(IO.Path.Combine(p_sDir, "none.xlsx"), IO.Path.Combine(p_sDir, "none_out.xlsx")))
         Assert.Contains(Screen.oDialogs, Function(s) s.Contains("ファイルのコピーに失敗しました"))
