@@ -385,12 +385,12 @@ Public Class CSeq
             If bSuccessExecute = True Then
                 woDB.CommitTS()
             End If
-            ' [TYPE] and [YMD] take the sequence type and the date. [SEQ] is zero-padded to
-            ' the digit count, so with 5 digits 42 becomes "00042".
+            ' [TYPE] and [YMD] take the sequence type and the date, [YM] its year and month. [SEQ]
+            ' is zero-padded to the digit count, so with 5 digits 42 becomes "00042".
             sSeq = sFmt
             sSeq = sSeq.Replace("[TYPE]", wsSeqSyubetu)
             sSeq = sSeq.Replace("[YMD]", oStrY)
-            sSeq = sSeq.Replace("[YM]", oStrY)
+            sSeq = sSeq.Replace("[YM]", oStrY.Left(6))
             sSeq = sSeq.Replace("[SEQ]", Num.Fmt(dSeq, New String("0"c, CInt(dketasu))))
 
             Return sSeq

@@ -154,8 +154,8 @@ Public Class CApp
     Public Shared Function GetDeviceCaps() As CApp_ScnDeviceInfo
         Dim rt As New CApp_ScnDeviceInfo
 
-        rt.DX = System.Windows.Forms.Screen.PrimaryScreen.Bounds.Height
-        rt.DY = System.Windows.Forms.Screen.PrimaryScreen.Bounds.Width
+        rt.DX = System.Windows.Forms.Screen.PrimaryScreen.Bounds.Width
+        rt.DY = System.Windows.Forms.Screen.PrimaryScreen.Bounds.Height
         Return rt
     End Function
     Public Shared Function Shell(ByRef stCmdLine As String, Optional ByRef eWaitProcess As Enum_WaitProcess = Enum_WaitProcess.No) As Boolean
@@ -164,10 +164,10 @@ Public Class CApp
         Dim oProcess As System.Diagnostics.Process
         Dim sFile As Str
 
-        If Mid(stCmdLine, 2, 1) = "\" Then
+        If Mid(stCmdLine, 2, 1) = ":" OrElse IO.Path.IsPathRooted(stCmdLine) Then
             sFile = New Str(stCmdLine)
         Else
-            sFile = New Str(CApp.ExePath & stCmdLine)
+            sFile = New Str(IO.Path.Combine(CApp.ExePath, stCmdLine))
         End If
 
         oProcess = New System.Diagnostics.Process

@@ -108,9 +108,9 @@ Public Class CBaseCtl_CtlAttribute
     End Property
 
     Public Function Clone() As Object Implements System.ICloneable.Clone
-        ' iGroup and iMaxLength are not copied, so the clone has 0 for both; the colours and the
-        ' two strings are copied.
         Dim oRet As New CBaseCtl_CtlAttribute
+        oRet.iGroup = Me.iGroup
+        oRet.iMaxLength = Me.iMaxLength
         oRet.oOrgBColor = Me.oOrgBColor
         oRet.oOrgFColor = Me.oOrgFColor
         oRet.sFormatting = Me.sFormatting

@@ -267,7 +267,8 @@ Public Class CBufferAry
         For i = 0 To iRowCnt - 1
             Dim oRowTmp As DataRow = oTableTmp.NewRow
             For Each oC In oCol
-                oRowTmp.Item(oC.sName) = oC.sBufferVal(i)
+                ' An empty number (a new row) goes in as NULL.
+                oRowTmp.Item(oC.sName) = If(oC.eColType = GalriVik.IDB.enum_DBColType.Number AndAlso Str.IsSP(oC.sBufferVal(i)), DBNull.Value, CObj(oC.sBufferVal(i)))
             Next
             oTableTmp.Rows.Add(oRowTmp)
         Next
@@ -315,6 +316,7 @@ Public Class CBufferAry
         Dim wstr As String
         Dim j As Integer
         For j = 0 To (Me.oDt.Rows.Count - 1)
+            If Me.oDt.Rows(j).RowState = DataRowState.Deleted Then Continue For
             wstr = ""
             For Each k As String In wLPkOrder
                 ' Key values are joined with a null char between them, so ("ab","c") and
@@ -358,7 +360,8 @@ Public Class CBufferAry
             If Not IsNothing(p_oDeletedDt) Then odbDataAdapter.Update(p_oDeletedDt) : p_oDeletedDt = Nothing
             odbDataAdapter.Update(Me.oDt)
             ' Indices in oDeleteIndex refer to rows as they were before the update, so they are
-            ' dropped once saved.
+            ' dropped once saved, and the rows deleted by it leave the buffer too.
+            If Me.oDeleteIndex.Count > 0 Then Me.setDataTable(Me.oDt)
             Me.oDeleteIndex.Clear()
         End If
         Return True
@@ -420,9 +423,10 @@ Public Class CBufferAry
             '削除用キーコマンド構築
             For Each oColAryTemp In Me.oCol
                 If oColAryTemp.eDBPrimarykey = CCol.enum_DBPrimarykey.Yes Then
-                    oWhereSql.Add("AND " & oColAryTemp.sDBColName & " = @" & oColAryTemp.sName)
+                    ' Key values are named @W_..., apart from the values an UPDATE sets.
+                    oWhereSql.Add("AND " & oColAryTemp.sDBColName & " = @W_" & oColAryTemp.sName)
                     opr = CApp.DB.getSqlParameter
-                    opr.ParameterName = "@" & oColAryTemp.sName
+                    opr.ParameterName = "@W_" & oColAryTemp.sName
                     opr.SourceColumn = oColAryTemp.sDBColName
                     ' Original values let the DELETE find the row as it was loaded, even if its
                     ' key was edited afterwards.
@@ -453,7 +457,12 @@ Public Class CBufferAry
                     ocmd.Parameters.Add(opr)
                 End If
             Next
-            ' The UPDATE reuses the key WHERE clause built for the DELETE.
+            ' The UPDATE reuses the key WHERE clause built for the DELETE, with its values as loaded.
+            For Each oKey As System.Data.Common.DbParameter In oD.DeleteCommand.Parameters
+                opr = CApp.DB.getSqlParameter
+                opr.ParameterName = oKey.ParameterName : opr.SourceColumn = oKey.SourceColumn : opr.SourceVersion = oKey.SourceVersion
+                ocmd.Parameters.Add(opr)
+            Next
             ocmd.CommandText = oInsUpdSql.getSql & vbCrLf & oWhereSql.Val
             oD.UpdateCommand = ocmd
 
@@ -478,7 +487,8 @@ Public Class CBufferAry
             If Not IsNothing(p_oDeletedDt) Then oD.Update(p_oDeletedDt) : p_oDeletedDt = Nothing
             oD.Update(Me.oDt)
             ' Indices in oDeleteIndex refer to rows as they were before the update, so they are
-            ' dropped once saved.
+            ' dropped once saved, and the rows deleted by it leave the buffer too.
+            If Me.oDeleteIndex.Count > 0 Then Me.setDataTable(Me.oDt)
             Me.oDeleteIndex.Clear()
             Return True
         End If
@@ -650,7 +660,8 @@ Public Class CBufferAry
                     i2 = i2 + 1
                 End If
             Next
-            Me.oPK = odca
+            ' With no key column there is no key to check.
+            Me.oPK = If(i2 = 0, Nothing, odca)
         End If
         'バッファーにデータを連れていきます
         Me.setDataTable(oDt)

@@ -126,7 +126,6 @@ Public Class CCheckBox
       .TabIndex = Me.TabIndex
       .TabStop = Me.TabStop
       .Tag = Me.Tag
-      .Text = Me.Text
       .TextAlign = Me.TextAlign
       .TextImageRelation = Me.TextImageRelation
       .UseVisualStyleBackColor = Me.UseVisualStyleBackColor
@@ -134,11 +133,16 @@ Public Class CCheckBox
 
       .sCodeOn = Me.sCodeOn
       .sCodeOff = Me.sCodeOff
+      ' The code is copied after the codes it is read against.
+      .Text = Me.Text
       .sBaseName = New Str(Me.sBaseName)
 
       'クリックイベントを新コントロールに渡す
       Dim handlers As System.ComponentModel.EventHandlerList = Me.Events()
-      AddHandler .Click, CType(handlers.Item("Click"), System.EventHandler)
+      ' The list is keyed by Control's own key object: EventClick on .NET, ClickEvent on Mono.
+      Dim oKey As Reflection.FieldInfo = GetType(Control).GetField("EventClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static)
+      If IsNothing(oKey) Then oKey = GetType(Control).GetField("ClickEvent", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static)
+      AddHandler .Click, CType(handlers.Item(oKey.GetValue(Nothing)), System.EventHandler)
     End With
     Return create
   End Function

@@ -389,7 +389,7 @@ Public Class CComboBox
         Dim sCurNm As New Str("CBASECTL")
         Dim wsCd As String, wsName As String, iCol As Integer
         Call CApp.DB.OpenCur(SQL, sCurNm)
-        p_oItem = Nothing
+        ClearItems()
         ' The blank entry is added before the first fetch, so it sits at index 0 even when the
         ' query returns no rows.
         If weWithSPLine = enum_WithSPLine.Yes Then AddItem("", "", eWithCDFlg)
@@ -475,9 +475,9 @@ Public Class CComboBox
         For i As Integer = 0 To p_oItem.Length - 1
             If IsNothing(p_oItem(i)) Then Continue For
             oStrInnerCd = New Str(p_oItem(i).code)
-            ' An item matches when its code begins with the given code, and the first such item in
-            ' list order wins; with codes "010" and "01" in that order, "01" selects "010".
-            If oStrInnerCd.Left(oStrCd.Len).Val = oStrCd Then
+            ' An item matches when its code equals the given code; with codes "010" and "01" in that
+            ' order, "01" selects "01".
+            If oStrInnerCd.Val = oStrCd.Val Then
                 ' The loop index doubles as the Items index. This holds only while p_oItem and
                 ' Items are filled and emptied together, as AddItem and ClearItems do.
                 MyBase.SelectedIndex = i
@@ -532,6 +532,7 @@ Public Class CComboBox
         'Nextコントロールに同じコントロールを登録している場合
         If ofrm.oESkip.CheckSkip(Me) = CEskip.enum_CheckSkip.MustSkipCheck Then
             sCode = ""
+            p_bCheckSkipped = True
             ofrm.oESkip.ErrClear()
             Return enum_CBaseCtl_PreCheck.NotNeedCDCheck
         End If
@@ -549,7 +550,7 @@ Public Class CComboBox
     Public Sub CheckErr() Implements IBaseCtl_KeypressCtrl.CheckErr
         sCode = ""
         CType(FindForm(), CForm).oESkip.SetErr(Me)
-        CType(FindForm(), CForm).setErr(Me, oCheck.sMsg)            'エラーならばエラー情報を登録、正解なら情報を削除
+        CType(FindForm(), CForm).setErr(Me, If(IsNothing(oCheck), "", oCheck.sMsg))            'エラーならばエラー情報を登録、正解なら情報を削除
 
     End Sub
 
@@ -558,6 +559,7 @@ Public Class CComboBox
     Protected Overrides Sub OnValidating(ByVal e As System.ComponentModel.CancelEventArgs) Implements IBaseCtl_KeypressCtrl.OnValidating
         ' When PreCheck says no check is needed, this returns before MyBase.OnValidating, so
         ' Validating handlers are not raised and Cancel stays False.
+        p_bCheckSkipped = False
         If PreCheck() = enum_CBaseCtl_PreCheck.NotNeedCDCheck Then _
             Exit Sub
         If Not IsNothing(oCheck) Then
@@ -574,9 +576,10 @@ Public Class CComboBox
         End If
     End Sub
 
-    'Validated(値が変わった後に自動実行)
+    'Validated(値が変わった後に自動実行)、チェックをスキップした値はチェック済みにしない
+    Private p_bCheckSkipped As Boolean
     Protected Overrides Sub OnValidated(ByVal e As System.EventArgs) Implements IBaseCtl_KeypressCtrl.OnValidated
-        CheckOK()
+        If Not p_bCheckSkipped Then CheckOK()
         MyBase.OnValidated(e)           'イベントハンドラの呼び出し
     End Sub
 

@@ -184,7 +184,7 @@ Public MustInherit Class CCtlAry
         iLast = p_oCol.Count - 1
         Dim ctl As System.Windows.Forms.Control = p_oCol.Item(iLast)
         Dim oFrm As System.Windows.Forms.Form = ctl.FindForm
-        oFrm.Controls.Remove(ctl)
+        ctl.Parent.Controls.Remove(ctl)
         p_oCol.RemoveAt(iLast)
     End Sub
 

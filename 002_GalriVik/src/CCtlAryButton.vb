@@ -52,7 +52,7 @@ Public Class CCtlAryButton
         For idx As Integer = 1 To iRows - 1
             AddRow(iLineMargin)
         Next
-        oFrm.Controls.Remove(oSrc)
+        oSrc.Parent.Controls.Remove(oSrc)
         oSrc = Nothing
 
     End Sub

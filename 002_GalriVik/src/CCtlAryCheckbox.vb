@@ -64,7 +64,7 @@ Public Class CCtlAryCheckbox
             AddRow(iLineMargin, Nothing)
         Next
 
-        oForm.Controls.Remove(oSrc)
+        oSrc.Parent.Controls.Remove(oSrc)
         oSrc = Nothing
     End Sub
 

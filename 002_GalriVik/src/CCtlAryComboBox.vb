@@ -59,7 +59,7 @@ Public Class CCtlAryComboBox
             AddRow(iLineMargin)
         Next
         ' Only the clones remain on the form.
-        oFrm.Controls.Remove(oSrc)
+        oSrc.Parent.Controls.Remove(oSrc)
         oSrc = Nothing
 
     End Sub

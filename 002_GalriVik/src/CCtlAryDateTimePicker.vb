@@ -58,7 +58,7 @@ Public Class CCtlAryDateTimePicker
         For idx As Integer = 1 To iRows - 1
             AddRow(iLineMargin)
         Next
-        oFrm.Controls.Remove(oSrc)
+        oSrc.Parent.Controls.Remove(oSrc)
         oSrc = Nothing
 
     End Sub

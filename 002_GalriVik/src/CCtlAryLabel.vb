@@ -53,7 +53,7 @@ Public Class CCtlAryLabel
         For idx As Integer = 1 To iRows - 1
             AddRow(iLineMargin)
         Next
-        oFrm.Controls.Remove(oSrc)
+        oSrc.Parent.Controls.Remove(oSrc)
         oSrc = Nothing
 
     End Sub

@@ -68,7 +68,7 @@ Public Class CCtlAryText
             AddRow(iLineMargin)
         Next
         ' The designed source leaves the form, so only its clones remain.
-        oFrm.Controls.Remove(oSrc)
+        oSrc.Parent.Controls.Remove(oSrc)
         oSrc = Nothing
 
     End Sub

@@ -73,6 +73,7 @@ Public Class CDBOracle
         If bHasErrors Then
         Else
             p_oCn = New OracleConnection
+            p_oReaders = New Dictionary(Of String, OracleDataReader)
 
             Try
                 Dim wConnStr As Str = New Str()
@@ -137,6 +138,10 @@ Public Class CDBOracle
         If bHasErrors Then
         Else
             Try
+                ' An open transaction is rolled back while its connection is still open.
+                If Not IsNothing(p_oTS) Then
+                    p_oTS.Rollback()
+                End If
                 p_oCn.Close()
                 p_oCn.Dispose()
                 p_oCn = Nothing
@@ -155,14 +160,11 @@ Public Class CDBOracle
                 Return False
             End Try
 
-            If Not IsNothing(p_oTS) Then
-                p_oTS.Rollback()
-            End If
             p_oTS = Nothing
 
             Dim oRdr As OracleDataReader
 
-            ' After Close, p_oReaders is Nothing, and only New creates it again.
+            ' After Close, p_oReaders is Nothing until the next Open creates it again.
             For Each oRdr In p_oReaders.Values
                 oRdr.Close()
                 oRdr.Dispose()
@@ -261,12 +263,14 @@ Public Class CDBOracle
             End Try
 
             ' Only the first row is read. When there is no row, SetCols is not called, so Cols
-            ' still hold the previous row.
+            ' still hold the previous row. The reader and its command are closed either way.
             If rd.Read() = False Then
+                rd.Close() : oCom.Dispose()
                 Return False
             End If
 
             SetCols(rd)
+            rd.Close() : oCom.Dispose()
 
             Return True
         End If
@@ -582,7 +586,8 @@ Public Class CDBOraCol
                 Return ""
             End If
 
-            Return CType(p_oVal, String)
+            ' Read after DateYMDHMS was set, only the date part is given.
+            Return Strings.Left(CType(p_oVal, String), 10)
         End Get
         Set(ByVal value As Str)
             ' ParseExact throws FormatException unless the value is exactly yyyy/MM/dd. The
@@ -604,9 +609,8 @@ Public Class CDBOraCol
                 Return ""
             End If
 
-            ' The getter returns the stored text unchanged. Read after DateYMDHMS was set, it
-            ' gives the full date and time.
-            Return CType(p_oVal, String)
+            ' Read after DateYMDHMS was set, only the time part is given.
+            Return Strings.Right(CType(p_oVal, String), 8)
         End Get
         Set(ByVal value As Str)
             Dim dt As DateTime

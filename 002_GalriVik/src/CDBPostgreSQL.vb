@@ -43,6 +43,8 @@ Public Class CDBPostgreSQL
         If bHasErrors Then Exit Function
 
         p_oCn = New NpgsqlConnection()
+        ' Close drops the cursor list, so each Open starts a new one.
+        p_oReaders = New Dictionary(Of String, NpgsqlDataReader)
 
         Try
             Dim StrCnct = New Str()
@@ -99,6 +101,10 @@ Public Class CDBPostgreSQL
     Public Overrides Function Close() As Boolean
         If bHasErrors Then Exit Function
         Try
+            ' An open transaction is rolled back while its connection is still open.
+            If Not IsNothing(p_oTS) Then   '前回TS中だった場合の対応
+                p_oTS.Rollback()
+            End If
             p_oCn.Close()
             p_oCn.Dispose()
 
@@ -114,9 +120,6 @@ Public Class CDBPostgreSQL
             Return (False)
         End Try
 
-        If Not IsNothing(p_oTS) Then   '前回TS中だった場合の対応
-            p_oTS.Rollback()
-        End If
         p_oTS = Nothing
         For Each oRdr As NpgsqlDataReader In p_oReaders.Values
             oRdr.Close()
@@ -429,7 +432,8 @@ Public Class CDBPostgreSQLCol
     Public Property DateYMD() As Str
         Get
             If p_bNull Then Return CType("", Str)
-            Return (CType(p_oVal, String))
+            ' Read after DateYMDHMS was set, only the date part is given.
+            Return Strings.Left(CType(p_oVal, String), 10)
         End Get
         Set(ByVal value As Str)
             Dim ldtmWork As Date = System.DateTime.ParseExact(value, "yyyy/MM/dd", System.Globalization.DateTimeFormatInfo.InvariantInfo, System.Globalization.DateTimeStyles.None)
@@ -441,7 +445,8 @@ Public Class CDBPostgreSQLCol
     Public Property DateHMS() As Str
         Get
             If p_bNull Then Return CType("", Str)
-            Return (CType(p_oVal, String))
+            ' Read after DateYMDHMS was set, only the time part is given.
+            Return Strings.Right(CType(p_oVal, String), 8)
         End Get
         Set(ByVal value As Str)
             Dim ldtmWork As Date = System.DateTime.ParseExact(value, "HH:mm:ss", System.Globalization.DateTimeFormatInfo.InvariantInfo, System.Globalization.DateTimeStyles.None)

@@ -204,7 +204,7 @@ Public Class CDateTimePicker
   ''' </summary>
   Private Sub SetToNullValue()
     _isNull = True
-    If Str.IsSP(_nullValue) Then
+    If Not Str.IsSP(_nullValue) Then
       MyBase.CustomFormat = "'" & _nullValue & "'"
     Else
       MyBase.CustomFormat = " "
@@ -449,6 +449,7 @@ Public Class CDateTimePicker
         'エラーでOKからのチェックスキップ
         'コードをクリア
         Me.sCode = ""
+        p_bCheckSkipped = True
         'FORMのEskipをクリア
         frm.oESkip.ErrClear()
         Return enum_CBaseCtl_PreCheck.NotNeedCDCheck
@@ -465,6 +466,7 @@ Public Class CDateTimePicker
   ''' Cancel and may change it. CheckErr follows only if Cancel is still set after both.
   ''' </summary>
   Protected Overrides Sub OnValidating(ByVal e As System.ComponentModel.CancelEventArgs) Implements IBaseCtl_KeypressCtrl.OnValidating
+    p_bCheckSkipped = False
     If Me.PreCheck() = enum_CBaseCtl_PreCheck.NotNeedCDCheck Then
       Exit Sub
     End If
@@ -489,11 +491,11 @@ Public Class CDateTimePicker
 #Region "IBaseCtl_Check[Validated]"
   ''' <summary>
   ''' CheckOK stores the current text as sCode, which is what lets the next PreCheck skip an
-  ''' unchanged value.
+  ''' unchanged value. A value whose check was skipped is not stored, so it is checked later.
   ''' </summary>
   Protected Overrides Sub OnValidated(ByVal e As System.EventArgs) Implements IBaseCtl_KeypressCtrl.OnValidated
     ' Validating OK
-    CheckOK()
+    If Not p_bCheckSkipped Then CheckOK()
     MyBase.OnValidated(e)
   End Sub
 #End Region
@@ -692,10 +694,12 @@ Public Class CDateTimePicker
     Me.sCode = ""
     'FORMのESKIPに記録
     CType(Me.FindForm(), CForm).oESkip.SetErr(Me)
-    CType(Me.FindForm(), CForm).setErr(Me, Me.oCheck.sMsg)
+    ' A cancel from a Validating handler alone has no check message.
+    CType(Me.FindForm(), CForm).setErr(Me, If(IsNothing(Me.oCheck), "", Me.oCheck.sMsg))
   End Sub
 
   Private p_sCode As Str
+  Private p_bCheckSkipped As Boolean
 #End Region
 
 

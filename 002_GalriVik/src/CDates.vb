@@ -76,8 +76,9 @@ Public Class CDates
         Get
             Dim dt_Buff As New Date
             ' Text that does not parse, including "", gives DateTime.MinValue instead of an
-            ' exception; callers test for that value.
-            If DateTime.TryParse(p_sDate, dt_Buff) = True Then '取得できたら
+            ' exception; callers test for that value. Eight digits are read as yyyyMMdd.
+            If DateTime.TryParse(p_sDate, dt_Buff) = True _
+            OrElse DateTime.TryParseExact(p_sDate, "yyyyMMdd", Nothing, Globalization.DateTimeStyles.None, dt_Buff) Then '取得できたら
                 Return dt_Buff
             Else
                 Return DateTime.MinValue
@@ -106,15 +107,15 @@ Public Class CDates
             End If
             ' "ff" keeps hundredths of a second; finer digits are dropped.
             If bYmd = True And bHms = True And bMS = True Then
-                p_sDate = Value.ToString("yyyy/MM/dd hh:mm:ss ff")
+                p_sDate = Value.ToString("yyyy/MM/dd HH:mm:ss ff")
             ElseIf bYmd = True And bHms = True Then
-                p_sDate = Value.ToString("yyyy/MM/dd hh:mm:ss")
+                p_sDate = Value.ToString("yyyy/MM/dd HH:mm:ss")
             ElseIf bYmd = True Then
                 p_sDate = Value.ToString("yyyy/MM/dd")
             ElseIf bHms = True And bMS = True Then
-                p_sDate = Value.ToString("hh:mm:ss ff")
+                p_sDate = Value.ToString("HH:mm:ss ff")
             ElseIf bHms = True Then
-                p_sDate = Value.ToString("hh:mm:ss")
+                p_sDate = Value.ToString("HH:mm:ss")
             End If
 
         End Set

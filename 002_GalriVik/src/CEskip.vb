@@ -68,8 +68,8 @@ Public Class CEskip
         Dim wF As CForm = CType(ctl.FindForm, CForm)
         Dim woNowActiveCtl As Control = wF.ActiveControl
 
-        If TypeOf woNowActiveCtl Is CButton AndAlso wF.oCmdF.oCol.Contains(ctl) Then
-            wiCmdfID = wF.oCmdF.oCol.IndexOf(ctl)
+        If TypeOf woNowActiveCtl Is CButton AndAlso wF.oCmdF.oCol.Contains(woNowActiveCtl) Then
+            wiCmdfID = wF.oCmdF.oCol.IndexOf(woNowActiveCtl)
             woCmdf = wF.oCmdF(wiCmdfID)
         End If
 

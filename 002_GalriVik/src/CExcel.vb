@@ -868,8 +868,8 @@ Public Class CExcel
         Try
             Me.OpenWorkBook(wsBookName)
             If Not Str.IsSP(wsSheetName) Then
-                Me.p_oExcelWb.PrintOut()
-                Exit Try
+                Me.p_oExcelWb.Worksheets(wsSheetName).PrintOut()
+                Return True
             End If
             Dim oSheet As Worksheet
 
@@ -880,6 +880,7 @@ Public Class CExcel
                     oSheet.PrintOut()
                 End If
             Next
+            Return True
 
         Catch ex As Exception
             Errors(ex)
@@ -905,12 +906,13 @@ Public Class CExcel
             Dim oResult As CLoc
             oResult = ParseFact(sSrc)
             Do While Str.Regexp(sSrc, "[+-]", lEnd)
-                lMark = InStr(sSrc, "+")
-                If InStr(sSrc, "+") > 0 Then
+                ' The next operator from lEnd on, whichever of the two comes first.
+                lMark = InStr(lEnd, sSrc, "+")
+                If lMark > 0 AndAlso (InStr(lEnd, sSrc, "-") = 0 OrElse lMark < InStr(lEnd, sSrc, "-")) Then
                     sRight = Str.Mid(sSrc, lMark + 1, -1)
                     oResult += Me.ParseFact(sRight)
-                ElseIf InStr(sSrc, "-") > 0 Then
-                    lMark = InStr(sSrc, "-")
+                ElseIf InStr(lEnd, sSrc, "-") > 0 Then
+                    lMark = InStr(lEnd, sSrc, "-")
                     sRight = Str.Mid(sSrc, lMark + 1, -1)
                     oResult -= Me.ParseFact(sRight)
                 End If

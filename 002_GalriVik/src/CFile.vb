@@ -166,6 +166,7 @@ Public Class CFile
             stLine = cReader.ReadLine()
             sAll.AddwithCr(stLine)
         Loop Until stLine Is Nothing
+        cReader.Close()
 
         '末尾のCRLFを消してから返す
         Return Str.TrimCRLF(sAll)

@@ -411,9 +411,9 @@ Public Class CForm
         For Each oCtl In Me.Controls
             oRect = oCtl.Bounds
             oRect.X = oRect.X * bDX
-            oRect.Y = oRect.Y * bDX
+            oRect.Y = oRect.Y * bDY
             oRect.Width = oRect.Width * bDX
-            oRect.Height = oRect.Height * bDX
+            oRect.Height = oRect.Height * bDY
             oCtl.Bounds = oRect
 
             If Not (TypeOf oCtl Is System.Windows.Forms.Label Or TypeOf oCtl Is System.Windows.Forms.VScrollBar Or TypeOf oCtl Is System.Windows.Forms.HScrollBar _

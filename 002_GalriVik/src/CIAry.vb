@@ -9,6 +9,7 @@ Public Class CIAry
     Private Const pC_iScrollBarWidth As Integer = 17
     Private Const pC_iScrollBarMargin As Integer = 1
     Private Const pC_sRowTitleColname As String = "No"
+    Private Const pC_sReadOrderColname As String = "_ReadOrder"
     Private Const pC_sRowTitleCtlName As String = "lblCIAryBodyNo"
     Private Const pC_sRowTitleCtlLabelName As String = "lblCIAryBodyNoTitle"
     ''' <summary>
@@ -301,14 +302,16 @@ Public Class CIAry
             End If
             oBuffer.Item(wiID, iIndex) = value
             If Me.getLLine_ScnTopLine <= iIndex _
-            And iIndex <= Me.getLLine_ScnTopLine + Me.iLines _
+            And iIndex < Me.getLLine_ScnTopLine + Me.iLines _
             And Not IsNothing(oBuffer(wiID).oCtl) Then
-                oBuffer(wiID).oCtl.item(iIndex).sBufferValue = value
-                If TypeOf (oBuffer(wiID).oCtl.item(iIndex)) Is IBaseCtl_KeypressCtrl Then
-                    CType(oBuffer(wiID).oCtl.item(iIndex), IBaseCtl_KeypressCtrl).Check()
+                ' The row's control is on screen line iIndex less the top line.
+                Dim iLine As Integer = iIndex - Me.getLLine_ScnTopLine
+                oBuffer(wiID).oCtl.item(iLine).sBufferValue = value
+                If TypeOf (oBuffer(wiID).oCtl.item(iLine)) Is IBaseCtl_KeypressCtrl Then
+                    CType(oBuffer(wiID).oCtl.item(iLine), IBaseCtl_KeypressCtrl).Check()
                 End If
-                If TypeOf (oBuffer(wiID).oCtl.item(iIndex)) Is IBaseCtl_Format Then
-                    CType(oBuffer(wiID).oCtl.item(iIndex), IBaseCtl_Format).Formating()
+                If TypeOf (oBuffer(wiID).oCtl.item(iLine)) Is IBaseCtl_Format Then
+                    CType(oBuffer(wiID).oCtl.item(iLine), IBaseCtl_Format).Formating()
                 End If
             End If
         End Set
@@ -880,28 +883,31 @@ Public Class CIAry
     ''' <seealso cref="CLabel.evt_SizeChange"></seealso>
     ''' </remarks>
     Protected Sub evthdl_TitleLabel_SizeChanged(ByVal sender As CLabel)
-        Dim ibase As Integer = Me.oTitle.IndexOf(sender)
-        Dim wsCtlName As String = CType(sender.sBaseName, String)
+        ' Titles are keyed by column name and columns by control name; ibase is the place in
+        ' oColnum of the column under the resized title.
+        Dim ibase As Integer = Me.oColnum.FindIndex(Function(s) Me.oColCtlParm.Item(s).sColName = Me.oTitle.getKey(sender))
+        Dim wsCtlName As String = Me.oColnum.Item(ibase)
         ' The width change is measured against the control on the first row. For example, a title
         ' widened from 80 to 100 moves every later column and title 20 pixels right.
         Dim wiRD As Integer = sender.Width - CType(Me.oCol.Item(wsCtlName).oCol.Item(0), Control).Width
         Dim wlstWidth(0) As Integer
         Dim widef As Integer = ibase
         wlstWidth(0) = sender.Width
+        ' The columns that follow without a title of their own are under the same title.
         For wi = ibase + 1 To Me.oColnum.Count - 1
-            If Not IsNothing(Me.oTitle.ItemByIndex(wi)) Then
+            If Me.oTitle.ContainsKey(Me.oColCtlParm.Item(Me.oColnum.Item(wi)).sColName) Then
                 Exit For
             End If
             widef = ibase
             ReDim Preserve wlstWidth(wlstWidth.Length)
-            wlstWidth(wlstWidth.Length - 1) = Me.oTitle.ItemByIndex(wi).Width
+            wlstWidth(wlstWidth.Length - 1) = Me.oCol.Item(Me.oColnum.Item(wi)).Width
         Next
         Dim wiWidthTotal As Integer = 0
         For wi = 0 To wlstWidth.Length - 1
             wiWidthTotal += wlstWidth(wi)
         Next
         Dim wiTotal As Integer = 0
-        Dim wiNewWidth(wlstWidth.Length) As Integer
+        Dim wiNewWidth(wlstWidth.Length - 1) As Integer
         For wi = 0 To wlstWidth.Length - 1 - 1
             wiNewWidth(wi) = CInt(sender.Width * (wlstWidth(wi) / wiWidthTotal))
             wiTotal = wiTotal + wiNewWidth(wi)
@@ -913,9 +919,11 @@ Public Class CIAry
         Next
         For wi = ibase + 1 To Me.oColnum.Count - 1
             wsCtlName = Me.oColnum.Item(wi)
-            With Me.oTitle.Item(wsCtlName)
-                .Left = .Left + wiRD
-            End With
+            If Me.oTitle.ContainsKey(Me.oColCtlParm.Item(wsCtlName).sColName) Then
+                With Me.oTitle.Item(Me.oColCtlParm.Item(wsCtlName).sColName)
+                    .Left = .Left + wiRD
+                End With
+            End If
             With Me.oCol.Item(wsCtlName)
                 .Left = .Left + wiRD
             End With
@@ -923,8 +931,8 @@ Public Class CIAry
     End Sub
 
     ''' <summary>
-    ''' A snapshot is taken only while no title has a sort order. Every later sort reorders that
-    ''' snapshot, and clearing all sort orders gives back the order it had when taken.
+    ''' The order of the rows is taken only while no title has a sort order. Every sort reorders the
+    ''' rows as they are then, edits included, and clearing all sort orders gives back that order.
     ''' </summary>
     Protected Sub evthdl_TitleLabel_SortOrderChanging(ByVal sender As CLabel)
         For Each wlbl As CLabel In Me.oTitle
@@ -933,6 +941,10 @@ Public Class CIAry
             End If
         Next
         Me.oRawData = oBuffer.getDataTable
+        Me.oRawData.Columns.Add(pC_sReadOrderColname, GetType(Integer))
+        For wi As Integer = 0 To Me.oRawData.Rows.Count - 1
+            Me.oRawData.Rows(wi)(pC_sReadOrderColname) = wi
+        Next
     End Sub
     ''' <summary>タイトルを押された時データをソートする</summary>
     ''' <param name="sender"></param>
@@ -949,12 +961,17 @@ Public Class CIAry
         Dim wDT As DataTable
         Dim wDV As DataView
 
-        wDT = Me.oRawData
+        ' The buffer's rows as they are now; oRawData holds each one's place in the order taken.
+        wDT = oBuffer.getDataTable
+        wDT.Columns.Add(pC_sReadOrderColname, GetType(Integer))
+        For wi As Integer = 0 To wDT.Rows.Count - 1
+            wDT.Rows(wi)(pC_sReadOrderColname) = If(wi < Me.oRawData.Rows.Count, Me.oRawData.Rows(wi)(pC_sReadOrderColname), wi)
+        Next
         wDV = New DataView(wDT)
         Dim wsCriteria As String = ""
         ' The sort string follows the order of the titles, not the order they were clicked in.
         ' Keys are column names, for example "Code ASC,Qty DESC", and must match the DataTable's
-        ' columns. An empty string leaves the DataView unsorted.
+        ' columns. With no sort order the rows go back to the order taken.
         For Each wlbl As CLabel In Me.oTitle
             With wlbl
                 If .eSortOrder <> CLabel.enum_SortOrder.None And wsCriteria <> "" Then
@@ -967,9 +984,10 @@ Public Class CIAry
                 End If
             End With
         Next
-        wDV.Sort = wsCriteria
+        wDV.Sort = If(wsCriteria = "", pC_sReadOrderColname, wsCriteria)
         Dim wdt2 As New DataTable
         wdt2 = wDV.ToTable
+        Me.oRawData = wdt2
         Me.oBuffer.setDataTable(wdt2)
         Me.ReDisp()
 
@@ -1508,9 +1526,9 @@ OnGotLine:
         End If
 
         If Me.iCurScreenLine < 0 Then
-            Me.iCurScreenLine = wToScnTop
-            Me.SetFocusLine(wToScnTop)
-            Me.OnGotLine(wToScnTop)
+            Me.iCurScreenLine = 0
+            Me.SetFocusLine(0)
+            Me.OnGotLine(0)
         Else
             Me.SetFocusLine(Me.iCurScreenLine)
         End If
@@ -1754,7 +1772,8 @@ OnGotLine:
             End If
         End If
         Dim wi As Integer
-        For wi = 0 To Me.oBuffer.getMaxBuff - 1
+        ' From the last row up, so deleting a row does not move the ones still to be looked at.
+        For wi = Me.oBuffer.getMaxBuff - 1 To 0 Step -1
             If Not Me.oBuffer.ValidBuff(wi) Then
                 Me.oBuffer.DeleteData(wi)
             End If

@@ -121,7 +121,8 @@ Public Class CIForm
             If oCol(ID).sVal <> Value Then
                 oCol(ID).sVal = Value
             End If
-            If Not Str.IsSP(oCol(ID).sDBColName) Then
+            ' In NoUpdate mode there is no table to write to.
+            If Not Str.IsSP(oCol(ID).sDBColName) AndAlso Not IsNothing(oDt) Then
                 oDt(oCol(ID).sDBColName, 0) = oCol(ID).sVal
             End If
             If TypeOf oCol(ID).oCtl Is CTextBox Then
@@ -221,7 +222,7 @@ Public Class CIForm
             Dim pos As Integer = SQL.InStr(jj.sDBColName)
             If pos = 0 Then Continue For
             Dim work As Str = SQL.Left(pos + Str.Len(jj.sDBColName) - 1)
-            pos = work.InStr(",")
+            pos = work.InStrRev(",")
             If pos = 0 Then Continue For
             work = work.Mid(pos + 1, -1)
             work.Trim()
@@ -263,7 +264,7 @@ Public Class CIForm
         For Each col As CCol In oCol
             ' Control contents go to the buffer first, then to row 0 of oDt.
             col.setBufferFromCtl()
-            If Not Str.IsSP(col.sDBColName) Then
+            If Not Str.IsSP(col.sDBColName) AndAlso Not IsNothing(Me.oDt) Then
                 Me.oDt(col.sDBColName, 0) = col.sVal
             End If
         Next
@@ -453,10 +454,11 @@ Public Class CIForm
         oWh.Add("WHERE 1 = 1")
         For Each col As CCol In oCol
             If col.eDBPrimarykey <> CCol.enum_DBPrimarykey.Yes Then Continue For
-            oWh.Add("AND " & col.sDBColName & " = @" & col.sName)
+            ' Key values are named @W_..., apart from the values an UPDATE sets.
+            oWh.Add("AND " & col.sDBColName & " = @W_" & col.sName)
 
             Dim oPrm As System.Data.Common.DbParameter = CApp.DB.getSqlParameter
-            oPrm.ParameterName = "@" & col.sName
+            oPrm.ParameterName = "@W_" & col.sName
             oPrm.SourceColumn = col.sDBColName
             ' Deleted rows have no Current version, so the key is matched on the value as loaded.
             oPrm.SourceVersion = DataRowVersion.Original
@@ -480,7 +482,13 @@ Public Class CIForm
             oPrm.ParameterName = "@" & col.sName
             oCmd.Parameters.Add(oPrm)
         Next
-        ' The UPDATE reuses the DELETE's key conditions; only columns marked updateable are set.
+        ' The UPDATE reuses the DELETE's key conditions, with their values as loaded; only columns
+        ' marked updateable are set.
+        For Each oKey As System.Data.Common.DbParameter In oDA.DeleteCommand.Parameters
+            Dim oPrm As System.Data.Common.DbParameter = CApp.DB.getSqlParameter
+            oPrm.ParameterName = oKey.ParameterName : oPrm.SourceColumn = oKey.SourceColumn : oPrm.SourceVersion = oKey.SourceVersion
+            oCmd.Parameters.Add(oPrm)
+        Next
         oCmd.CommandText = oSql.getSql & vbCrLf & oWh.Val
         oDA.UpdateCommand = oCmd
 

@@ -275,7 +275,7 @@ Public Class CLabel
                 oLine = New Label
                 oLine.Width = 3
                 oLine.BorderStyle = Windows.Forms.BorderStyle.Fixed3D
-                oLine.Height = oContainer.Height
+                oLine.Height = If(IsNothing(oContainer), FindForm.ClientSize.Height, oContainer.Height)
                 oLine.Top = 0
                 If IsNothing(oContainer) Then
                     FindForm.Controls.Add(oLine)
@@ -293,7 +293,7 @@ Public Class CLabel
             Me.Width = iMov
             ' The line is placed in container coordinates, so the horizontal scroll value is
             ' subtracted from the width.
-            oLine.Left = iMov - oContainer.HorizontalScroll.Value
+            oLine.Left = iMov - If(IsNothing(oContainer), 0, oContainer.HorizontalScroll.Value)
             Exit Sub
         End If
 
@@ -315,7 +315,7 @@ Public Class CLabel
             Dim iMov As Integer = e.Location.X
             If iMov <= pC_iMinimumWidth Then iMov = pC_iMinimumWidth
             Me.Width = iMov
-            oContainer.Controls.Remove(oLine)
+            oLine.Parent.Controls.Remove(oLine)
             oLine = Nothing
 
             OnSizeChange()

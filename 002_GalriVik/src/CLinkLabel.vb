@@ -113,12 +113,11 @@ Public Class CLinkLabel
 
 #Region " toolTip "
   ''' <summary>
-  ''' Sets a tooltip when the text is wider than the label. The form is cast directly, so any
-  ''' overflowing text change needs the label to be on a CForm already, including changes made while
-  ''' the label is being set up.
+  ''' Sets a tooltip when the text is wider than the label and the label is on a CForm; a label not
+  ''' yet on one, as while it is being set up, gets none.
   ''' </summary>
   Protected Overrides Sub OnTextChanged(ByVal e As System.EventArgs)
-    If TextRenderer.MeasureText(Me.Text, Me.Font).Width > Me.Width Then
+    If TextRenderer.MeasureText(Me.Text, Me.Font).Width > Me.Width AndAlso TypeOf Me.FindForm() Is CForm Then
       CType(Me.FindForm(), CForm).setToolTip(Me)
     End If
 

@@ -171,6 +171,13 @@ Public Class CListBox
     Private mouseDownPoint As Point
     Private dragDropSourceItemIndex As Integer
 
+    Protected Overrides Sub OnMouseDown(ByVal e As System.Windows.Forms.MouseEventArgs)
+        ' A drag starts from the item pressed; on no item (-1) it does not start.
+        Me.mouseDownPoint = e.Location
+        Me.dragDropSourceItemIndex = Me.IndexFromPoint(e.Location)
+        MyBase.OnMouseDown(e)
+    End Sub
+
     Protected Overrides Sub OnMouseUp(ByVal e As System.Windows.Forms.MouseEventArgs)
         Me.mouseDownPoint = Point.Empty
         MyBase.OnMouseUp(e)
@@ -215,12 +222,16 @@ Public Class CListBox
 
             ' Swaps the two items rather than inserting. Dragging item 0 of A,B,C onto item 2
             ' gives C,B,A.
-            I = Me.Items(itemData.Index)
-            Me.Items(itemData.Index) = Me.Items(dropIndex)
-            Me.Items(dropIndex) = I
+            ' Only an item of this list dropped on one of its items is moved: an empty list, or a
+            ' row this list lacks, moves nothing.
+            If dropIndex >= 0 AndAlso itemData.Index < Me.Items.Count Then
+                I = Me.Items(itemData.Index)
+                Me.Items(itemData.Index) = Me.Items(dropIndex)
+                Me.Items(dropIndex) = I
 
-            ' Selects the moved item at its new position.
-            Me.SelectedItem = I
+                ' Selects the moved item at its new position.
+                Me.SelectedItem = I
+            End If
         End If
         MyBase.OnDragDrop(drgevent)
     End Sub

@@ -255,6 +255,7 @@ Public Class CLstwin
         If oIAry.getScnLine_ScnCurLine() = -1 Then
             Dim sMSG As String = "行を選択してください"
             GalriVik.CMsg.Warning(sMSG)
+            Exit Sub
         End If
         If oIAry.oBuffer.getMaxBuff = 0 Then
             '選択処理しないで戻る場合

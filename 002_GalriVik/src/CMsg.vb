@@ -23,7 +23,7 @@ Public Class CMsg
     Public Shared Sub Warning(ByRef msg As String)
 
         ' サーバでmsgboxは動作しないので、クライアント動作時だけ
-        If CApp.eSystemID = CApp.enum_SystemID.Client Then
+        If CApp.eSystemID = CApp.enum_SystemID.Client Or CApp.eSystemID = CApp.enum_SystemID.DirectClient Then
             CApp.NoWait()
             MsgBox(msg, MsgBoxStyle.Exclamation, "警告")
         End If

@@ -112,7 +112,11 @@ End Class
 
         SyncLock CApp.oThreadRes
             oDel = CType(ar.AsyncState, del_sendlog)
-            oDel.EndInvoke(ar)
+            Try
+                oDel.EndInvoke(ar)
+            Catch ex As Exception
+                'サーバと接続できないログは捨てる（スレッドで落ちないようにする）
+            End Try
             CApp.oThreadRes.Remove(ar)
         End SyncLock
     End Sub
@@ -361,6 +365,10 @@ End Class
         If Str.IsSP(sAdminMailAddress) Then Exit Sub
 
         Dim sbMailBody As New Str
+        sbMailBody.AddwithCr(Me.sMsg)
+        sbMailBody.AddwithCr("ErrSrc=" & Me.sErrSource)
+        sbMailBody.AddwithCr("ErrMsg=" & Me.sErrMessage)
+        sbMailBody.AddwithCr(Me.sCallStack)
 
         Dim oMail As New System.Net.Mail.MailMessage()
 

@@ -51,7 +51,6 @@ Public Class CRadioGrp
         If TypeOf ctrl Is CRadioButton Then
           With CType(ctrl, CRadioButton)
             If .sCode = value Then
-              If .Text = value Then Exit For
               .Checked = True
               Exit Property
             End If

@@ -34,7 +34,8 @@ Public Class CSocket
         Dim oEndPoint As System.Net.EndPoint
 
         oHostEntry = System.Net.Dns.GetHostEntry("localhost")
-        oEndPoint = New System.Net.IPEndPoint(oHostEntry.AddressList(0), wiPort)
+        ' The socket is IPv4, so the host's first IPv4 address is taken.
+        oEndPoint = New System.Net.IPEndPoint(Array.Find(oHostEntry.AddressList, Function(o) o.AddressFamily = Net.Sockets.AddressFamily.InterNetwork), wiPort)
         oSocket.Bind(oEndPoint)
         oSocket.Listen(pC_iListenQueue)
     End Sub
@@ -114,6 +115,7 @@ Public Class CSocket
 
         'デシリアライズ(バイナリ->オブジェクト)
         oFormatter = New BinaryFormatter
+        oFormatter.Binder = New CNetBinder
         oRet = oFormatter.Deserialize(oStream)
         oStream.Close()
         oStream.Dispose()
@@ -130,7 +132,7 @@ Public Class CSocket
         Dim oEndPoint As System.Net.EndPoint
 
         oHostEntry = System.Net.Dns.GetHostEntry(wsHost)
-        oEndPoint = New System.Net.IPEndPoint(oHostEntry.AddressList(0), wiPort)
+        oEndPoint = New System.Net.IPEndPoint(Array.Find(oHostEntry.AddressList, Function(o) o.AddressFamily = Net.Sockets.AddressFamily.InterNetwork), wiPort)
 
         oSocket.Connect(oEndPoint)
     End Sub
@@ -285,6 +287,7 @@ Public Class CSocket
         '最後にデシリアライズ
         oComprStr.Position = 0
         oFormatter = New BinaryFormatter
+        oFormatter.Binder = New CNetBinder
         oRet = oFormatter.Deserialize(oComprStr)
         oComprStr.Close()
         oComprStr.Dispose()
@@ -301,4 +304,24 @@ Public Class CSocket
         End Set
     End Property
 #End Region
+
+    ''' <summary>
+    ''' Lets received data build only the types that the messages are made of: this library's
+    ''' classes and enums, DataTable (with the Version it carries), and the plain value types and
+    ''' strings, or arrays of these.
+    ''' Any other type is refused.
+    ''' </summary>
+    Protected Class CNetBinder
+        Inherits System.Runtime.Serialization.SerializationBinder
+        Public Overrides Function BindToType(ByVal wsAssemblyName As String, ByVal wsTypeName As String) As Type
+            Dim oType As Type = Type.GetType(wsTypeName & ", " & wsAssemblyName)
+            Dim oElm As Type = oType
+            If Not IsNothing(oElm) AndAlso oElm.IsArray Then oElm = oElm.GetElementType()
+            If IsNothing(oElm) OrElse Not (oElm.Assembly Is GetType(CSocket).Assembly OrElse oElm.IsPrimitive _
+               OrElse oElm Is GetType(String) OrElse oElm Is GetType(Decimal) OrElse oElm Is GetType(DateTime) OrElse oElm Is GetType(Version) OrElse oElm Is GetType(DataTable)) Then
+                Throw New System.Runtime.Serialization.SerializationException("受信できない型です。[" & wsTypeName & "]")
+            End If
+            Return oType
+        End Function
+    End Class
 End Class

@@ -496,6 +496,7 @@ Public Class CTextBox
     ''' </summary>
     ''' <returns></returns>
     ''' <remarks></remarks>
+    Private p_bCheckSkipped As Boolean
     Public Function PreCheck() As enum_CBaseCtl_PreCheck Implements IBaseCtl_KeypressCtrl.PreCheck
         ' The host form must be a CForm, because oESkip and setErr are reached through it.
         Dim [oF] As CForm = Me.FindForm
@@ -527,6 +528,7 @@ Public Class CTextBox
         If [oF].oESkip.CheckSkip(Me) = CEskip.enum_CheckSkip.MustSkipCheck Then
             'チェックをスキップする。
             Me.sCode = ""
+            p_bCheckSkipped = True
             [oF].oESkip.ErrClear()
 
             Return enum_CBaseCtl_PreCheck.NotNeedCDCheck
@@ -557,7 +559,8 @@ Public Class CTextBox
         End If
         CType(Me.FindForm, CForm).oESkip.SetErr(Me)
 
-        CType(Me.FindForm, CForm).setErr(Me, Me.oCheck.sMsg)
+        ' A cancel from a Validating handler alone has no check message.
+        CType(Me.FindForm, CForm).setErr(Me, If(IsNothing(Me.oCheck), "", Me.oCheck.sMsg))
     End Sub
 
     ''' <summary>
@@ -566,6 +569,7 @@ Public Class CTextBox
     ''' </summary>
     Protected Overrides Sub OnValidating(ByVal e As System.ComponentModel.CancelEventArgs) Implements IBaseCtl_KeypressCtrl.OnValidating
         'Check前処理
+        p_bCheckSkipped = False
         If Me.PreCheck = enum_CBaseCtl_PreCheck.NotNeedCDCheck Then
             Exit Sub
         End If
@@ -610,12 +614,13 @@ Public Class CTextBox
     End Function
 
     ''' <summary>
-    ''' The framework raises this only after validation that was not cancelled. Empty or skipped
-    ''' text also reaches it, so sCode takes Text here.
+    ''' The framework raises this only after validation that was not cancelled. Empty text also
+    ''' reaches it, so sCode takes Text here; text whose check was skipped keeps sCode cleared, so it
+    ''' is checked on a later pass.
     ''' </summary>
     Protected Overrides Sub OnValidated(ByVal e As System.EventArgs) Implements IBaseCtl_KeypressCtrl.OnValidated
         'Check成功時
-        Me.CheckOK()
+        If Not p_bCheckSkipped Then Me.CheckOK()
         MyBase.OnValidated(e)
     End Sub
 #End Region

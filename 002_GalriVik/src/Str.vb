@@ -423,7 +423,7 @@ Public Class Str
         Dim w_sOut As Str
 
         w_sOut = New Str(wi_sStr)
-        For w_iCNT = 1 To wi_sStr.Len
+        For w_iCNT = 1 To w_sOut.Len
             w_iEcPt = InStr(w_sYoun, Mid(w_sOut, w_iCNT, 1))
             If w_iEcPt > 0 Then
                 ' One character replaces one character, so positions after the current one do not
@@ -474,8 +474,9 @@ Public Class Str
             'アスキーコードの取得 
             w_siRasc = InStr(sZAscii, Mid(sTemp, w_siCnt, 1))
 
-            ' Expects each mark to follow one of the base kana listed in sZAscii.
-            If (w_siRasc > 0 And w_siRasc < 3) Then
+            ' A mark merges only when it follows one of the base kana listed in sZAscii; any other
+            ' mark stays as it is.
+            If (w_siRasc > 0 And w_siRasc < 3) AndAlso w_siCnt > 1 AndAlso InStr(sZAscii, Mid(sTemp, w_siCnt - 1, 1)) > 2 Then
                 w_siAC = InStr(sZAscii, Mid(sTemp, w_siCnt - 1, 1))
                 ' For a voiced mark, the base position minus 2 gives the sText position: ｶ at 3
                 ' gives 1, ガ.
@@ -839,7 +840,7 @@ Public Class Str
         End If
         ' Removes at most one pair at each end. A pair ending the text starts at position Len - 1:
         ' for "ab" & vbCrLf, that is 4 - 1 = 3.
-        If InStrRev(s, vbCrLf) = Len(s) - 1 Then
+        If Len(s) >= 2 AndAlso InStrRev(s, vbCrLf) = Len(s) - 1 Then
             s = Left(s, Len(s) - 2)
         End If
         Return s
