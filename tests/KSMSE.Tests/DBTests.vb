@@ -45,7 +45,9 @@ Public Class DBTests
         Assert.Equal(6, oDB.ColsCount())
         Assert.Equal("", oDB("Z").Str.Val)
         Assert.Equal("2026/01/02 03:04:05", oDB(5).getBufferVal)
+        Assert.Equal({"2026/01/02", "03:04:05"}, {CObj(oDB(5)).DateYMD.Val, CObj(oDB(5)).DateHMS.Val})
         Assert.False(oDB.GetRecord("SELECT コード FROM 名称マスタ WHERE 分類 = 'T_NONE'"))
+        Assert.True(oDB.Execute("UPDATE 名称マスタ SET 名称 = '一' WHERE 分類 = 'T_DB' AND コード = '1'"))
         oDB.Close()
     End Sub
 
@@ -71,6 +73,13 @@ Public Class DBTests
         oDB.CommitTS()
         Assert.Equal(IDB.enum_TransactionStatus.No, oDB.GetTransactionStatus())
         Assert.Equal("2", Screen.Scalar("SELECT count(*) FROM 名称マスタ WHERE 分類 = 'T_DB'"))
+        ' Closing in a transaction rolls it back; the same object opens again and reads.
+        oDB.BeginTS()
+        oDB.Execute("DELETE FROM 名称マスタ WHERE 分類 = 'T_DB'")
+        Assert.True(oDB.Close())
+        Assert.Equal("2", Screen.Scalar("SELECT count(*) FROM 名称マスタ WHERE 分類 = 'T_DB'"))
+        Assert.True(CObj(oDB).Open("localhost", "ksmse", "ksmse", "ksmse"))
+        Assert.True(oDB.OpenCur("SELECT コード FROM 名称マスタ WHERE 分類 = 'T_DB'", "T") AndAlso oDB.Fetch("T"))
         oDB.Close()
     End Sub
 

@@ -30,7 +30,7 @@ Public Class ExcelTests
             oForm.Cell("A2").Style.Font.Bold = True
             Rows(oBook.AddWorksheet("セクション定義"),
                  {"明細", "A3", "", "PORT", "2", wsBreakKeys, "D1", "[PAGENUM]/[MAXPAGE]頁", "A1:D4", "", "", "", "SELECT 所属コード, 担当コード, 担当名 FROM 担当マスタ WHERE 1 = 1 [WHERE] ORDER BY 所属コード, 担当コード"},
-                 {"所属", "F1", "", "LAND", "", "", "", "", "", "", "", "", "SELECT コード, 名称 FROM 名称マスタ WHERE 分類 = '所属コード' [WHERE] ORDER BY コード"})
+                 {"所属", "F1", "R1C6+R1C1-R1C1", "LAND", "", "", "", "", "", "", "", "", "SELECT コード, 名称 FROM 名称マスタ WHERE 分類 = '所属コード' [WHERE] ORDER BY コード"})
             Rows(oBook.AddWorksheet("項目定義"),
                  {"明細", "コード", "担当コード", "A3", "", "", "A2"},
                  {"明細", "名前", "担当名", "B3", "", "", ""},
@@ -105,6 +105,7 @@ Public Class ExcelTests
         Assert.True(o.SaveAs(sCopy))
         Assert.True(o.CloseWorkBook())
         Assert.True(o.Close())
+        Assert.True(New CExcel().Print(sCopy, "写し"))
         Using oBook As New XLWorkbook(sCopy)
             Assert.Equal("値", oBook.Worksheet("写し").Cell("A2").GetString())
             Assert.Equal("担当一覧", oBook.Worksheet("写し").Cell("A1").GetString())

@@ -84,12 +84,21 @@ Public Class FormTests
             o.Init("SELECT 所属コード, 担当コード, 担当名 FROM 担当マスタ WHERE 担当コード = '21'")
             Assert.Equal({"200", "21", "佐藤花子"}, oCtls.Select(Function(c) c.Text).ToArray())
             Assert.Equal(40, oCtls(2).iMaxLength)
+            oCtls(1).Text = "22"
             oCtls(2).Text = "佐藤次郎"
             o.WriteBuff()
             Assert.True(o.Update())
-            Assert.Equal("佐藤次郎", Screen.Scalar("SELECT 担当名 FROM 担当マスタ WHERE 担当コード = '21'"))
+            Assert.Equal("22:佐藤次郎", Screen.Scalar("SELECT string_agg(担当コード || ':' || 担当名, ',') FROM 担当マスタ WHERE 所属コード = '200'"))
             o.Clear()
             Assert.Equal({"", "", ""}, oCtls.Select(Function(c) c.Text).ToArray())
+            ' A read-only record keeps edits on the screen; every column of its one table can be written.
+            Dim oView As New CIForm(GetType(eCol)) With {.eUpdateMode = CIForm.enum_UpdateMode.NoUpdate}
+            oView.AddCol(eCol.TantoName, oCtls(2), "担当名", CCol.enum_DBAttribute.NoAttribute)
+            oView.Init("SELECT 担当名 FROM 担当マスタ WHERE 担当コード = '11'")
+            oView(eCol.TantoName) = New Str("x")
+            oView.WriteBuff()
+            oView.setColumnUpdateable(New Str("SELECT 所属コード, 担当名 FROM 担当マスタ"))
+            Assert.Equal(CCol.enum_DBUpdateable.Yes, oView.oCol(eCol.TantoName).eDBUpdateable)
         End Using
     End Sub
 
@@ -202,8 +211,12 @@ Public Class FormTests
                 oCtl.Text = {"300", "31", "鈴木"}(i)
                 Screen.Key(oFrm, Keys.Enter)
             Next
+            CType(oAry.oCtlAry(eCol.TantoCD)(1), Control).Focus()
+            Application.DoEvents()
+            oAry.Delete()
             Assert.True(oAry.Update())
-            Assert.Equal("100:11,100:12,200:21,300:31", Rows())
+            Assert.Equal("100:11,200:21,300:31", Rows())
+            Assert.Equal({"11", "21", "31"}, Codes(oAry))
         End Using
     End Sub
 
@@ -221,6 +234,17 @@ Public Class FormTests
             Assert.True(oAry.Update())
             Assert.Equal("100:11,200:21", Rows())
         End Using
+        ' The check takes every emptied row out.
+        Using oFrm = ListForm(CIAry.enum_MakeRowTitle.No, CBufferAry.enum_DelteMode.BufferDelete, oAry, oTitles)
+            For Each i In {eCol.SyozokuCD, eCol.TantoCD, eCol.TantoName}
+                oAry(i, 0) = New Str("")
+                oAry(i, 1) = New Str("")
+            Next
+            CType(oAry.oCtlAry(eCol.TantoName)(0), Control).Focus()
+            Application.DoEvents()
+            Assert.True(oAry.Check())
+            Assert.Equal(0, oAry.oBuffer.getMaxBuff())
+        End Using
     End Sub
 
     <Fact>
@@ -235,6 +259,20 @@ Public Class FormTests
                 oSeen.Add(String.Join(",", Codes(oAry)) & "/" & CType(oAry.oCtlAry(eCol.TantoCD)(0), Control).Text)
             Next
             Assert.Equal({"12,21,11/12", "11,21,12/11", "11,12,21/11"}, oSeen.ToArray())
+            ' An edit made while sorted is kept by the next sort and by the way back.
+            GetType(Control).GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(oTitles(eCol.TantoName), {EventArgs.Empty})
+            oAry(eCol.TantoName, 0) = New Str("z")
+            For i As Integer = 1 To 2
+                GetType(Control).GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(oTitles(eCol.TantoName), {EventArgs.Empty})
+                oSeen.Add(String.Join(",", Codes(oAry)))
+            Next
+            Assert.Equal({"12,11,21", "11,12,21"}, oSeen.Skip(3).ToArray())
+            Assert.Equal("z", oAry(eCol.TantoName, 1).Val)
+            ' Widening a title widens its column and moves the later ones.
+            Dim oLefts = {oTitles(eCol.TantoCD).Left + 40, CType(oAry.oCtlAry(eCol.TantoCD)(0), Control).Left + 40}
+            oTitles(eCol.SyozokuCD).Width = 150
+            oTitles(eCol.SyozokuCD).OnSizeChange()
+            Assert.Equal({150, oLefts(0), oLefts(1)}, {oAry.oCtlAry(eCol.SyozokuCD).Width, oTitles(eCol.TantoCD).Left, CType(oAry.oCtlAry(eCol.TantoCD)(0), Control).Left})
         End Using
     End Sub
 
@@ -291,6 +329,58 @@ Public Class FormTests
                 CType(c, IBaseCtl).Clear()
             Next
             Assert.Equal({"0", "", "", "", ""}, {oCheck.sBufferValue.Val, oCombo.sBufferValue.Val, oLink.sBufferValue.Val, oList.sBufferValue.Val, oGrp.sBufferValue.Val})
+            oGrp.Controls.Add(New CRadioButton With {.sCode = "3", .Text = "3", .Top = 40})
+            oGrp.sBufferValue = New Str("3")
+            Assert.Equal("3", oGrp.sBufferValue.Val)
+            oDate.NullValue = "未入力"
+            oDate.sBufferValue = New Str("")
+            Assert.Equal("'未入力'", CType(oDate, DateTimePicker).CustomFormat)
+
+            ' A list loaded again holds its entries once, and a code selects its own entry, not a longer one.
+            oCombo.SetList("SELECT '010' AS コード, 'a' AS 名称 UNION ALL SELECT '01', 'b'", CComboBox.enum_WithCDflg.Yes)
+            Assert.True(oCombo.SelectCD("01"))
+            Assert.Equal({"3", "01"}, {oCombo.Items.Count.ToString(), oCombo.GetCode()})
+
+            ' A clone keeps the box's codes, its state and its Click handlers.
+            Dim iClicks As Integer = 0
+            Dim oOn As New CCheckBox With {.sCodeOn = "Y"}
+            AddHandler oOn.Click, Sub() iClicks += 1
+            oOn.sBufferValue = New Str("Y")
+            Dim oCopy As CCheckBox = CType(oOn.Clone(), CCheckBox)
+            Assert.Equal("Y", oCopy.Text)
+            GetType(Control).GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(oCopy, {EventArgs.Empty})
+            Assert.Equal(1, iClicks)
+
+            ' Set up off a form, a long link text gets no tool tip; a title resized on the form itself draws its line there.
+            Dim oLong As New CLinkLabel With {.Width = 10}
+            oLong.Text = "とても長いリンクの文字列"
+            Dim oTitle As New CLabel With {.Width = 100, .Height = 20, .Top = 100, .bSortable = True}
+            oFrm.Controls.Add(oTitle)
+            For Each s In {"OnMouseDown", "OnMouseMove", "OnMouseUp"}
+                GetType(CLabel).GetMethod(s, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(oTitle, {New MouseEventArgs(MouseButtons.Left, 1, 98, 5, 0)})
+            Next
+            Assert.Equal(98, oTitle.Width)
+
+            ' A box with no check, cancelled by a Validating handler, shows the error; a skipped check leaves the value unchecked.
+            Dim oFree As New CTextBox With {.eType = enum_CBaseCtl_StrType.All, .Top = 150, .Text = "a"}
+            oFrm.Controls.Add(oFree)
+            AddHandler oFree.Validating, Sub(s, e) e.Cancel = True
+            Dim oArgs As New ComponentModel.CancelEventArgs
+            GetType(CTextBox).GetMethod("OnValidating", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(oFree, {oArgs})
+            Assert.True(oArgs.Cancel)
+            oFrm.oESkip.bSkipFlg = True
+            oFree.Text = "b"
+            GetType(CTextBox).GetMethod("OnValidating", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(oFree, {New ComponentModel.CancelEventArgs})
+            GetType(CTextBox).GetMethod("OnValidated", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(oFree, {EventArgs.Empty})
+            Assert.Equal("", oFree.sCode)
+            oFrm.oESkip.bSkipFlg = False
+
+            ' The form's controls are scaled from the 1024x768 design: across by the width, down by the height.
+            Dim oBox As New Panel With {.Top = 60, .Height = 30}
+            oFrm.Controls.Add(oBox)
+            oFrm.ScreenSizeInit()
+            Dim oBounds = Windows.Forms.Screen.PrimaryScreen.Bounds
+            Assert.Equal({CInt(60 * oBounds.Height / 768), CInt(30 * oBounds.Height / 768)}, {oBox.Top, oBox.Height})
 
             Dim oBar As New CPgBar
             oFrm.Controls.Add(oBar)

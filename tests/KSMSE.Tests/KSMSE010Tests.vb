@@ -58,6 +58,8 @@ Public Class KSMSE010Tests
             Assert.Contains("100:総務部", oItems)
             Assert.Equal({"", "11", "12", "21"}, Combo(oFrm, "cmbHTantoCD").Items.Cast(Of Object).Select(Function(o) o.ToString()).ToArray())
             Assert.Contains("佐藤花子", Combo(oFrm, "cmbHTantoName").Items.Cast(Of Object).Select(Function(o) o.ToString()))
+            ' The designed row controls in the panel give way to their rows.
+            Assert.Empty(oFrm.Controls.Find("txtSyozokuCD", True).Concat(oFrm.Controls.Find("lblSyozokuName", True)))
         End Using
     End Sub
 
@@ -104,6 +106,8 @@ Public Class KSMSE010Tests
             oAry.oVscrBar.Value = oAry.iLines
             Application.DoEvents()
             Assert.Equal(oAry(TantoCD, oAry.iLines).Val, Cell(oFrm, TantoCD, 0).Text)
+            oAry(TantoName, oAry.iLines + 1) = New Str("変更")
+            Assert.Equal("変更", Cell(oFrm, TantoName, 1).Text)
         End Using
     End Sub
 
@@ -143,8 +147,9 @@ Public Class KSMSE010Tests
         Using oFrm = Screen.Open(Of frmKSMSE010)()
             Screen.Key(oFrm, Keys.F3)
             Type(oFrm, TantoName, 1, "山本二郎")
+            Type(oFrm, TantoCD, 2, "22")
             Screen.Key(oFrm, Keys.F6)
-            Assert.Equal("100:11:山田太郎,100:12:山本二郎,200:21:佐藤花子", Rows())
+            Assert.Equal("100:11:山田太郎,100:12:山本二郎,200:22:佐藤花子", Rows())
         End Using
     End Sub
 

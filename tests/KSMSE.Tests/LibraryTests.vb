@@ -71,6 +71,8 @@ Public Class LibraryTests
         Assert.Equal("T_SEQ-20260102-005", CSeq.GetSeq("T_SEQ", "20260102"))
         Assert.Equal(IDB.enum_TransactionStatus.No, CApp.DB.GetTransactionStatus())
         Assert.Equal(Screen.Scalar("SELECT to_char(now(), 'YYYYMMDD')"), Str.Mid(CSeq.GetSeq("T_SEQ"), 7, 8))
+        Screen.Sql("UPDATE 連番管理マスタ SET フォーマット = '[YM]-[SEQ]' WHERE 連番種別 = 'T_SEQ' AND 採番年月日 = '00000000'")
+        Assert.Equal("202601-006", CSeq.GetSeq("T_SEQ", "20260102"))
     End Sub
 
     <Fact>

@@ -63,6 +63,7 @@ Public Class LogTests
             Try
                 CMsg.Warning(sDirect)
                 Assert.Equal("DirectClient:Warning", LogRow(sDirect))
+                Assert.Contains("警告:" & sDirect, Screen.oDialogs)
 
                 For Each oChannel In Runtime.Remoting.Channels.ChannelServices.RegisteredChannels
                     Runtime.Remoting.Channels.ChannelServices.UnregisterChannel(oChannel)
@@ -166,6 +167,9 @@ Public Class LogTests
         oClient.sendData(New CNetBaseCls With {.sServiceID = CNetBaseCls.enum_NetServiceID.Log, .oData = oTable})
         Assert.True(oDone.WaitOne(5000))
         Assert.Equal(oTable.Rows(9999)("名称"), CType(CType(oAsync, CNetBaseCls).oData, DataTable).Rows(9999)("名称"))
+        ' A type that no message is made of is not built from received data.
+        oClient.sendData(New CNetBaseCls With {.oData = New List(Of String) From {"a"}})
+        Assert.Throws(Of Runtime.Serialization.SerializationException)(Function() oServer.getObjData())
         oClient.Close()
         oServer.Close()
         oListener.Close()

@@ -11,6 +11,8 @@ Public Class UtilTests
         Assert.Equal("アイ", Str.LeftB(New Str("アイウ"), 4).Val)
         Assert.Equal("イウ", Str.MidB(New Str("アイウ"), 3).Val)
         Assert.Equal(3, Str.InStrB(New Str("アA"), New Str("A")))
+        Assert.Equal({"a", "ab"}, {Str.TrimCRLF("a"), Str.TrimCRLF("ab" & vbCrLf)})
+        Assert.Equal({"ガウﾞ", "ｷﾔ"}, {Str.HK2WK(New Str("ｶﾞｳﾞ")).Val, Str.Youon2Normal(New Str(" ｷｬ ")).Val})
     End Sub
 
     <Fact>
@@ -60,6 +62,8 @@ Public Class UtilTests
         Assert.False(CDates.ChkLDate(New Str("200713")))
         Assert.True(CDates.ChkLDate(New Str("abc")))
         Assert.Throws(Of Exception)(Function() New CDates("20071332"))
+        Assert.Equal(New Date(2007, 1, 31), New CDates("20070131").ValDate)
+        Assert.Equal("2007/01/31 15:04:05", New CDates With {.ValDate = New Date(2007, 1, 31, 15, 4, 5)}.Val)
     End Sub
 
     <Fact>
