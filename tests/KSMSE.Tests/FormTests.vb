@@ -118,6 +118,10 @@ Public Class FormTests
             oCtls(0).Focus()
             oCtls(0).Text = "100"
             Assert.True(o.Check())
+            ' Leaving a field for a button that is not a checking key skips its check.
+            oFrm.oESkip.iCheckFuncIDs = New List(Of Integer) From {3}
+            oFrm.ActiveControl = oOK
+            Assert.Equal(CEskip.enum_CheckSkip.MustSkipCheck, oFrm.oESkip.CheckSkip(oCtls(0)))
         End Using
     End Sub
 
@@ -374,6 +378,29 @@ Public Class FormTests
             GetType(CTextBox).GetMethod("OnValidated", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(oFree, {EventArgs.Empty})
             Assert.Equal("", oFree.sCode)
             oFrm.oESkip.bSkipFlg = False
+            Dim oDay As New CDateTimePicker With {.Top = 180}
+            oFrm.Controls.Add(oDay)
+            oDay.sBufferValue = New Str("20070131")
+            AddHandler oDay.Validating, Sub(s, e) e.Cancel = True
+            GetType(CDateTimePicker).GetMethod("OnValidating", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(oDay, {New ComponentModel.CancelEventArgs})
+
+            ' Rows made from a box in a panel leave the panel, the last one first.
+            Dim oPanel As New Panel With {.Top = 200}
+            oFrm.Controls.Add(oPanel)
+            Dim oRowSrc As New CTextBox With {.Name = "txtRow"}
+            oPanel.Controls.Add(oRowSrc)
+            Dim oRows As New CCtlAryText
+            oRows.Make(oRowSrc, 3, 25)
+            oRows.DelRow()
+            Assert.Equal(2, oPanel.Controls.Count)
+
+            ' An item dropped on an empty list moves nothing.
+            Dim oDrag As Type = GetType(CListBox).GetNestedType("DragDropItemData", Reflection.BindingFlags.NonPublic)
+            Dim oDrop As New DragEventArgs(New DataObject(oDrag.FullName, Activator.CreateInstance(oDrag, 0)), 0, 0, 0, DragDropEffects.Move, DragDropEffects.Move)
+            Dim oEmpty As New CListBox
+            oFrm.Controls.Add(oEmpty)
+            GetType(CListBox).GetMethod("OnDragDrop", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(oEmpty, {oDrop})
+            Assert.Equal(0, oEmpty.Items.Count)
 
             ' The form's controls are scaled from the 1024x768 design: across by the width, down by the height.
             Dim oBox As New Panel With {.Top = 60, .Height = 30}

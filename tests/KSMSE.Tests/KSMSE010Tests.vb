@@ -108,6 +108,9 @@ Public Class KSMSE010Tests
             Assert.Equal(oAry(TantoCD, oAry.iLines).Val, Cell(oFrm, TantoCD, 0).Text)
             oAry(TantoName, oAry.iLines + 1) = New Str("変更")
             Assert.Equal("変更", Cell(oFrm, TantoName, 1).Text)
+            oAry.iCurScreenLine = -1
+            Assert.True(oAry.Disp(oAry.iLines))
+            Assert.Equal(0, oAry.iCurScreenLine)
         End Using
     End Sub
 
