@@ -11,6 +11,11 @@ Public Class FormTests
 
     Private Shared oSeen As New List(Of String)
 
+    '''<summary>コントロールの非公開イベント処理（OnClick など）を利用者の操作と同じく呼ぶ</summary>
+    Private Shared Sub Raise(ByVal oCtl As Control, ByVal sMethod As String, ByVal oArgs As Object)
+        oCtl.GetType().GetMethod(sMethod, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(oCtl, {oArgs})
+    End Sub
+
     '''<summary>検索ウィンドウで F4 検索し、iLine 行目をクリックして F12 で選ぶ</summary>
     Private Shared Sub PickRow(ByVal iLine As Integer)
         Screen.oOnDialog = Sub(f)
@@ -21,7 +26,7 @@ Public Class FormTests
                                    oSeen.Add(oAry("担当名", i).Val)
                                Next
                                Dim oCell = CType(oAry.oCol.Itembyindex(oAry.oCol.Count - 1)(iLine), Control)
-                               GetType(Control).GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(oCell, {EventArgs.Empty})
+                               Raise(oCell, "OnClick", EventArgs.Empty)
                                Screen.Key(f, Keys.F12)
                            End Sub
     End Sub
@@ -131,7 +136,7 @@ Public Class FormTests
         Application.DoEvents()
         oCtl.Select(iCaret, 0)
         Dim e As New KeyPressEventArgs(c)
-        GetType(Control).GetMethod("OnKeyPress", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(oFrm, {e})
+        Raise(oFrm, "OnKeyPress", e)
         Return Not e.Handled
     End Function
 
@@ -259,15 +264,15 @@ Public Class FormTests
             oTitles(eCol.TantoName).bSortable = True
             Dim oSeen As New List(Of String)
             For i As Integer = 1 To 3
-                GetType(Control).GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(oTitles(eCol.TantoName), {EventArgs.Empty})
+                Raise(oTitles(eCol.TantoName), "OnClick", EventArgs.Empty)
                 oSeen.Add(String.Join(",", Codes(oAry)) & "/" & CType(oAry.oCtlAry(eCol.TantoCD)(0), Control).Text)
             Next
             Assert.Equal({"12,21,11/12", "11,21,12/11", "11,12,21/11"}, oSeen.ToArray())
             ' An edit made while sorted is kept by the next sort and by the way back.
-            GetType(Control).GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(oTitles(eCol.TantoName), {EventArgs.Empty})
+            Raise(oTitles(eCol.TantoName), "OnClick", EventArgs.Empty)
             oAry(eCol.TantoName, 0) = New Str("z")
             For i As Integer = 1 To 2
-                GetType(Control).GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(oTitles(eCol.TantoName), {EventArgs.Empty})
+                Raise(oTitles(eCol.TantoName), "OnClick", EventArgs.Empty)
                 oSeen.Add(String.Join(",", Codes(oAry)))
             Next
             Assert.Equal({"12,11,21", "11,12,21"}, oSeen.Skip(3).ToArray())
@@ -352,7 +357,7 @@ Public Class FormTests
             oOn.sBufferValue = New Str("Y")
             Dim oCopy As CCheckBox = CType(oOn.Clone(), CCheckBox)
             Assert.Equal("Y", oCopy.Text)
-            GetType(Control).GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(oCopy, {EventArgs.Empty})
+            Raise(oCopy, "OnClick", EventArgs.Empty)
             Assert.Equal(1, iClicks)
 
             ' Set up off a form, a long link text gets no tool tip; a title resized on the form itself draws its line there.
@@ -361,7 +366,7 @@ Public Class FormTests
             Dim oTitle As New CLabel With {.Width = 100, .Height = 20, .Top = 100, .bSortable = True}
             oFrm.Controls.Add(oTitle)
             For Each s In {"OnMouseDown", "OnMouseMove", "OnMouseUp"}
-                GetType(CLabel).GetMethod(s, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(oTitle, {New MouseEventArgs(MouseButtons.Left, 1, 98, 5, 0)})
+                Raise(oTitle, s, New MouseEventArgs(MouseButtons.Left, 1, 98, 5, 0))
             Next
             Assert.Equal(98, oTitle.Width)
 
@@ -370,19 +375,19 @@ Public Class FormTests
             oFrm.Controls.Add(oFree)
             AddHandler oFree.Validating, Sub(s, e) e.Cancel = True
             Dim oArgs As New ComponentModel.CancelEventArgs
-            GetType(CTextBox).GetMethod("OnValidating", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(oFree, {oArgs})
+            Raise(oFree, "OnValidating", oArgs)
             Assert.True(oArgs.Cancel)
             oFrm.oESkip.bSkipFlg = True
             oFree.Text = "b"
-            GetType(CTextBox).GetMethod("OnValidating", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(oFree, {New ComponentModel.CancelEventArgs})
-            GetType(CTextBox).GetMethod("OnValidated", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(oFree, {EventArgs.Empty})
+            Raise(oFree, "OnValidating", New ComponentModel.CancelEventArgs)
+            Raise(oFree, "OnValidated", EventArgs.Empty)
             Assert.Equal("", oFree.sCode)
             oFrm.oESkip.bSkipFlg = False
             Dim oDay As New CDateTimePicker With {.Top = 180}
             oFrm.Controls.Add(oDay)
             oDay.sBufferValue = New Str("20070131")
             AddHandler oDay.Validating, Sub(s, e) e.Cancel = True
-            GetType(CDateTimePicker).GetMethod("OnValidating", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(oDay, {New ComponentModel.CancelEventArgs})
+            Raise(oDay, "OnValidating", New ComponentModel.CancelEventArgs)
 
             ' Rows made from a box in a panel leave the panel, the last one first.
             Dim oPanel As New Panel With {.Top = 200}
@@ -399,7 +404,7 @@ Public Class FormTests
             Dim oDrop As New DragEventArgs(New DataObject(oDrag.FullName, Activator.CreateInstance(oDrag, 0)), 0, 0, 0, DragDropEffects.Move, DragDropEffects.Move)
             Dim oEmpty As New CListBox
             oFrm.Controls.Add(oEmpty)
-            GetType(CListBox).GetMethod("OnDragDrop", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(oEmpty, {oDrop})
+            Raise(oEmpty, "OnDragDrop", oDrop)
             Assert.Equal(0, oEmpty.Items.Count)
 
             ' The form's controls are scaled from the 1024x768 design: across by the width, down by the height.
