@@ -29,7 +29,7 @@ Public Class frmKSMSE010
         '--------------------------------
         '入力チェック属性設定
         '--------------------------------
-        Dim sCSQL As GalriVik.CSQL
+        Dim sCSQL As GalriVik.CSql
 
         '--------------------------------
         '配列インスタンス設定処理
@@ -57,7 +57,7 @@ Public Class frmKSMSE010
         End With
 
         '入力チェック属性設定(明細)
-        sCSQL = New GalriVik.CSQL
+        sCSQL = New GalriVik.CSql
         ' Uses the same 分類 condition as the display join, so the name shown while editing agrees
         ' with 所属名 in the list.
         sCSQL.Add("SELECT 名称 FROM 名称マスタ WHERE 分類 = '所属コード' AND コード = '[CODE]'")
@@ -99,12 +99,12 @@ Public Class frmKSMSE010
         '-------------------------------------------------------
         '所属コード
         '-------------------------------------------------------
-        Dim sCsql As New GalriVik.CSQL
+        Dim sCsql As New GalriVik.CSql
 
         sCsql.Clear()
 
         sCsql.Add("SELECT コード ,名称 FROM 名称マスタ WHERE 分類 = '所属コード' GROUP BY コード,名称 ORDER BY コード,名称")
-        cmbHSyozokuCD.SetList(CType(sCsql, GalriVik.Str).Val, GalriVik.CComboBox.enum_WithCDflg.Yes)
+        cmbHSyozokuCD.SetList(sCsql, GalriVik.CComboBox.enum_WithCDflg.Yes)
         '-------------------------------------------------------
         '担当コード
         '-------------------------------------------------------
@@ -136,7 +136,7 @@ Public Class frmKSMSE010
     '''=========================================================================
     Private Sub FK_disp()
 
-        Dim sSQL As New GalriVik.CSQL
+        Dim sSQL As New GalriVik.CSql
 
 
         ' LEFT JOIN keeps staff whose department code has no 名称マスタ entry; 所属名 is then empty for
@@ -207,13 +207,10 @@ Public Class frmKSMSE010
         '登録処理
         oAry.Update()
 
-        Dim s1 As String
-
         '成功通知
-        s1 = "更新しました。"
         ' Header_set runs only at load, so codes or names added by this update do not appear in
         ' the filter lists until the form is reopened.
-        GalriVik.CMsg.Info(s1)
+        GalriVik.CMsg.Info("更新しました。")
 
         '再表示
         FK_disp()
