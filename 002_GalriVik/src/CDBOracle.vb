@@ -177,7 +177,7 @@ Public Class CDBOracle
         End If
     End Function
 
-    Public Overrides Function OpenCur(ByVal SQL As String, Optional ByRef CurIndex As String = "DefCur") As Boolean
+    Public Overrides Function OpenCur(ByVal SQL As String, Optional ByRef CurIndex As String = pC_sDefaultCurIndex) As Boolean
         If bHasErrors Then
 
         Else
@@ -217,7 +217,7 @@ Public Class CDBOracle
         End If
     End Function
 
-    Public Overrides Function CloseCur(Optional ByRef CurIndex As String = "DefCur") As Boolean
+    Public Overrides Function CloseCur(Optional ByRef CurIndex As String = pC_sDefaultCurIndex) As Boolean
         If bHasErrors Then
         Else
             If CurIndex = pC_sDefaultCurIndex Then
@@ -276,7 +276,7 @@ Public Class CDBOracle
         End If
     End Function
 
-    Public Overrides Function Fetch(Optional ByRef CurIndex As String = "DefCur") As Boolean
+    Public Overrides Function Fetch(Optional ByRef CurIndex As String = pC_sDefaultCurIndex) As Boolean
         If bHasErrors Then
 
         Else
@@ -593,11 +593,10 @@ Public Class CDBOraCol
             ' ParseExact throws FormatException unless the value is exactly yyyy/MM/dd. The
             ' date is stored as re-formatted text.
             Dim dt As DateTime
-            dt = CDate(DateTime.ParseExact(
+            dt = DateTime.ParseExact(
                            value, "yyyy/MM/dd",
                            System.Globalization.DateTimeFormatInfo.InvariantInfo,
                            System.Globalization.DateTimeStyles.None)
-                       )
             p_oVal = dt.ToString("yyyy/MM/dd")
             p_bNull = False
             p_eColType = CDBOracle.enum_DBColType.Date_enum
@@ -614,11 +613,10 @@ Public Class CDBOraCol
         End Get
         Set(ByVal value As Str)
             Dim dt As DateTime
-            dt = CDate(DateTime.ParseExact(
+            dt = DateTime.ParseExact(
                            value, "HH:mm:ss",
                            System.Globalization.DateTimeFormatInfo.InvariantInfo,
                            System.Globalization.DateTimeStyles.None)
-                       )
             p_oVal = dt.ToString("HH:mm:ss")
             p_bNull = False
             p_eColType = CDBOracle.enum_DBColType.Date_enum
@@ -634,11 +632,10 @@ Public Class CDBOraCol
         End Get
         Set(ByVal value As Str)
             Dim dt As DateTime
-            dt = CDate(DateTime.ParseExact(
+            dt = DateTime.ParseExact(
                            value, "yyyy/MM/dd HH:mm:ss",
                            System.Globalization.DateTimeFormatInfo.InvariantInfo,
                            System.Globalization.DateTimeStyles.None)
-                       )
             p_oVal = dt.ToString("yyyy/MM/dd HH:mm:ss")
             p_bNull = False
             p_eColType = CDBOracle.enum_DBColType.Date_enum
@@ -702,8 +699,6 @@ Public Class CDBOraCol
             If Type() = CDBOracle.enum_DBColType.Str Then
                 ret = Me.Str.Val
             ElseIf Type() = CDBOracle.enum_DBColType.Date_enum Then
-                ret = Me.DateYMD.Val
-                ret = Me.DateHMS.Val
                 ret = Me.DateYMDHMS.Val
             ElseIf Type() = CDBOracle.enum_DBColType.Number Then
                 ret = Me.Num.ToString

@@ -304,7 +304,7 @@ Public Class CDBPostgreSQL
             CMsg.Errors(exp)
             bHasErrors = False
         End Try
-        Return (CType(p_oCols("SYSD"), String))
+        Return p_oCols("SYSD")
     End Function
 
     Public Sub New()
@@ -331,8 +331,6 @@ Public Class CDBPostgreSQL
     End Sub
 
     Public Overrides Function ExecGrp() As Boolean
-        Dim oSql As New CSql
-
         For Each sSql As String In oExecGrpSql
             If Execute(sSql) = False Then Return False
         Next
@@ -398,15 +396,15 @@ Public Class CDBPostgreSQLCol
 
     Overrides Property [Str]() As Str
         Get
-            If p_bNull Then Return CType("", Str)
+            If p_bNull Then Return ""
             If TypeOf p_oVal Is Str Then
                 Return CType(p_oVal, Str)
             End If
             '型を判定して返す
             If TypeOf p_oVal Is Double Then
-                Return CType(p_oVal.ToString, Str)
+                Return p_oVal.ToString
             End If
-            Return CType(CType(p_oVal, String), Str)
+            Return CStr(p_oVal)
         End Get
         Set(ByVal value As Str)
             p_oVal = value
@@ -431,7 +429,7 @@ Public Class CDBPostgreSQLCol
     End Property
     Public Property DateYMD() As Str
         Get
-            If p_bNull Then Return CType("", Str)
+            If p_bNull Then Return ""
             ' Read after DateYMDHMS was set, only the date part is given.
             Return Strings.Left(CType(p_oVal, String), 10)
         End Get
@@ -444,7 +442,7 @@ Public Class CDBPostgreSQLCol
     End Property
     Public Property DateHMS() As Str
         Get
-            If p_bNull Then Return CType("", Str)
+            If p_bNull Then Return ""
             ' Read after DateYMDHMS was set, only the time part is given.
             Return Strings.Right(CType(p_oVal, String), 8)
         End Get
@@ -458,7 +456,7 @@ Public Class CDBPostgreSQLCol
     End Property
     Public Property DateYMDHMS() As Str
         Get
-            If p_bNull Then Return CType("", Str)
+            If p_bNull Then Return ""
             Return (CType(p_oVal, String))
         End Get
         Set(ByVal value As Str)
@@ -485,11 +483,7 @@ Public Class CDBPostgreSQLCol
             If Me.Type = CDBPostgreSQL.enum_DBColType.Str Then
                 Return Me.Str.Val
             ElseIf Me.Type = CDBPostgreSQL.enum_DBColType.Date_enum Then
-                Dim PW As String
-                PW = Me.DateYMD.Val
-                PW = Me.DateHMS.Val
-                PW = Me.DateYMDHMS.Val
-                Return PW
+                Return Me.DateYMDHMS.Val
             ElseIf Me.Type = CDBPostgreSQL.enum_DBColType.Number Then
                 Return Me.Num.ToString
             Else
