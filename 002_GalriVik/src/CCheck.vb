@@ -1,7 +1,7 @@
 Imports System.Windows.Forms
 Public Class CCheck
     Private Const pC_sDefaultMsg = "コードが無効です。"
-    Private p_oSQL As String
+    Private p_sSQL As String
     Private p_oCtl As IBaseCtl
     Private p_delCheckFunc As del_CCheck_CheckFunc
     Private p_sDefaultMsg As String = pC_sDefaultMsg
@@ -38,7 +38,7 @@ Public Class CCheck
 
     Public Sub New(ByVal oCtl As IBaseCtl, ByVal SQL As Str, Optional ByVal sMsg As String = pC_sDefaultMsg, Optional ByVal oNameCtl As IBaseCtl = Nothing)
         p_oCtl = oCtl
-        p_oSQL = New Str(SQL)
+        p_sSQL = New Str(SQL)
         p_sDefaultMsg = New Str(sMsg)
         Me.oNameCtl = oNameCtl
     End Sub
@@ -63,10 +63,10 @@ Public Class CCheck
 
     Property SQL() As Str
         Get
-            Return CType(p_oSQL, Str)
+            Return p_sSQL
         End Get
         Set(ByVal Value As Str)
-            p_oSQL = Value
+            p_sSQL = Value
         End Set
     End Property
 
@@ -96,14 +96,12 @@ Public Class CCheck
             ws_SQL = New Str(SQL)
             If InStr(SQL, "[CODE]") > 0 Then
                 Dim sCode As Str = oCtl.sBufferValue
-                If Not IsNothing(sCode) AndAlso InStr(CType(sCode, String), "'") > 0 Then
-                    sCode = CType(Replace(CType(sCode, String), "'", "''"), Str)
+                If Not IsNothing(sCode) AndAlso InStr(sCode, "'") > 0 Then
+                    sCode = Replace(sCode, "'", "''")
                 End If
                 ws_SQL = ws_SQL.Replace("[CODE]", sCode)
             End If
-            Dim b As Boolean
-            b = (CApp.DB.GetRecord(ws_SQL))
-            If b Then
+            If CApp.DB.GetRecord(ws_SQL) Then
                 If Not oNameCtl Is Nothing Then
                     If CApp.DB.ColsContainsColumn("名称") Then
                         oNameCtl.sBufferValue = CApp.Cols("名称").Str

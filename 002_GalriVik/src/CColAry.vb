@@ -80,9 +80,7 @@ Public Class CColAry
             If TypeOf (oCtl(iCtlIndex)) Is IBaseCtl Then
                 Return Not oCtl(iCtlIndex).Enabled
             Else
-                Dim bRet As Boolean
-                bRet = Nothing
-                Return bRet
+                Return False
             End If
         End Get
         Set(ByVal value As Boolean)

@@ -183,7 +183,6 @@ Public MustInherit Class CCtlAry
         Dim iLast As Integer
         iLast = p_oCol.Count - 1
         Dim ctl As System.Windows.Forms.Control = p_oCol.Item(iLast)
-        Dim oFrm As System.Windows.Forms.Form = ctl.FindForm
         ctl.Parent.Controls.Remove(ctl)
         p_oCol.RemoveAt(iLast)
     End Sub

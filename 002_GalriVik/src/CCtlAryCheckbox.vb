@@ -52,9 +52,6 @@ Public Class CCtlAryCheckbox
     ''' top 100 with margin 20 and iRows 3 gives tops 100, 120 and 140.
     ''' </summary>
     Sub Make(ByVal oSrc As CCheckBox, ByVal iRows As Integer, ByVal iLineMargin As Integer)
-        Dim oForm As Form = oSrc.FindForm()
-
-
         p_sBaseName = oSrc.Name
         oParent = oSrc.Parent
 

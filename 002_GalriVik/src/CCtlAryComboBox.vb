@@ -48,8 +48,6 @@ Public Class CCtlAryComboBox
                     ByVal iRows As Integer, _
                     ByVal iLineMargin As Integer)
 
-        Dim oFrm As System.Windows.Forms.Form = oSrc.FindForm
-
         ' Must be set before AddRow, which adds each clone to oParent.
         p_sBaseName = oSrc.Name
         oParent = oSrc.Parent

@@ -47,8 +47,6 @@ Public Class CCtlAryDateTimePicker
                     ByVal iRows As Integer, _
                     ByVal iLineMargin As Integer)
 
-        Dim oFrm As System.Windows.Forms.Form = oSrc.FindForm
-
         ' This goes through the sBaseName setter, which stores a new Str built from the value.
         sBaseName = oSrc.Name
         oParent = oSrc.Parent

@@ -43,8 +43,6 @@ Public Class CCtlAryLabel
                     ByVal iRows As Integer, _
                     ByVal iLineMargin As Integer)
 
-        Dim oFrm As System.Windows.Forms.Form = oSrc.FindForm
-
         p_sBaseName = oSrc.Name
         oParent = oSrc.Parent
 

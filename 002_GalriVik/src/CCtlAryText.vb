@@ -57,8 +57,6 @@ Public Class CCtlAryText
                     ByVal iRows As Integer, _
                     ByVal iLineMargin As Integer)
 
-        Dim oFrm As System.Windows.Forms.Form = oSrc.FindForm
-
         ' Base name and parent must be set before AddRow, which adds each clone to oParent.
         p_sBaseName = oSrc.Name
         oParent = oSrc.Parent
@@ -116,9 +114,8 @@ Public Class CCtlAryText
                 Exit Property
             End If
             For i As Integer = 0 To oCol.Count - 1
-                DirectCast(Me.Item(i), CTextBox).MaxLength = Value
+                Me.Item(i).MaxLength = Value
             Next
-            Exit Property
         End Set
     End Property
 
