@@ -225,7 +225,7 @@ End Class
 
 Public Class CSeq
     Const pC_sYMD_DefineRecord As String = "00000000"
-    Const pC_sDefuaultSeqKetasu As Integer = 5
+    Const pC_iDefaultSeqKetasu As Integer = 5
     ''' <summary>
     ''' Returns the next formatted number for the type and date, or "" on any failure, so
     ''' callers must check for an empty result. CApp.DB is used when no database is passed.
@@ -235,7 +235,7 @@ Public Class CSeq
                                   Optional ByVal woDB As IDB = Nothing) As String
 
         Dim oStrY As Str = New Str(wsYMD)
-        Dim bSuccessExecute As Boolean
+        Dim bStartedTS As Boolean
         Dim sSql As CSql
         Dim dketasu As Double
         Dim dSaidai As Double
@@ -256,7 +256,7 @@ Public Class CSeq
         SyncLock woDB
             sSql = New CSql
 
-            bSuccessExecute = False
+            bStartedTS = False
 
             '--------------------------------------------------
             ' 桁数、最小連番、最大連番、フォーマットの取得
@@ -281,7 +281,7 @@ Public Class CSeq
             ' nines of that width, so 5 digits gives 99999, and the format becomes the number
             ' alone, zero-padded to that width.
             If Double.IsNaN(dketasu) = True Then
-                dketasu = pC_sDefuaultSeqKetasu
+                dketasu = pC_iDefaultSeqKetasu
             End If
             If Double.IsNaN(dSaisyo) = True Then
                 dSaisyo = 1
@@ -304,7 +304,7 @@ Public Class CSeq
             ' only while its message is shown, as the DB classes do, and returns "".
             If woDB.GetTransactionStatus = IDB.enum_TransactionStatus.No Then
                 woDB.BeginTS()
-                bSuccessExecute = True
+                bStartedTS = True
             End If
 
             sSql.Clear()
@@ -331,7 +331,7 @@ Public Class CSeq
                 rs = woDB.Execute(sSql)
 
                 If rs = False Then
-                    If bSuccessExecute = True Then
+                    If bStartedTS = True Then
                         woDB.RollBackTS()
                     End If
 
@@ -348,7 +348,7 @@ Public Class CSeq
                 ' date.
                 If woDB.bHasErrors = True Then
 
-                    If bSuccessExecute = True Then
+                    If bStartedTS = True Then
                         woDB.RollBackTS()
                     End If
 
@@ -368,7 +368,7 @@ Public Class CSeq
                     rs = woDB.Execute(oSql.getSql)
                     If rs = False Then
 
-                        If bSuccessExecute = True Then
+                        If bStartedTS = True Then
                             woDB.RollBackTS()
                         End If
 
@@ -382,7 +382,7 @@ Public Class CSeq
                 End If
             End If
 
-            If bSuccessExecute = True Then
+            If bStartedTS = True Then
                 woDB.CommitTS()
             End If
             ' [TYPE] and [YMD] take the sequence type and the date, [YM] its year and month. [SEQ]
@@ -675,10 +675,9 @@ Public Class CSqlParser
         Dim i As Integer
         Dim dt As CDatatable
         Dim c As IDBCol
-        Dim ii As Integer
         Dim oUpperSql As New Str(wsSql)
         Dim s As Str
-        Dim oSqlIgnoreQuoatation As New Str(UCase(wsSql))
+        Dim oSqlIgnoreBracket As New Str(UCase(wsSql))
         Dim oSql As New Str(wsSql)
         ' Keywords are looked for in the upper-cased copies; every clause string is cut from the
         ' caller's text at the same positions, so quoted literals keep their case.
@@ -711,30 +710,30 @@ Public Class CSqlParser
         '括弧内は無視
         '--------------------
         regex = New System.Text.RegularExpressions.Regex("\([^()]*\)")
-        match = regex.Match(oSqlIgnoreQuoatation)
+        match = regex.Match(oSqlIgnoreBracket)
         While match.Success
             ' Each bracket pair, innermost first, is overwritten with spaces of its own length, so
             ' positions found in this copy still index oUpperSql. WHERE and FROM inside brackets
             ' are therefore skipped.
-            oSqlIgnoreQuoatation = regex.Replace(oSqlIgnoreQuoatation, Function(m) Str.StringsMake(" ", m.Length))
-            match = regex.Match(oSqlIgnoreQuoatation)
+            oSqlIgnoreBracket = regex.Replace(oSqlIgnoreBracket, Function(m) Str.StringsMake(" ", m.Length))
+            match = regex.Match(oSqlIgnoreBracket)
 
         End While
         regex = New System.Text.RegularExpressions.Regex("\[.*\]")
-        match = regex.Match(oSqlIgnoreQuoatation)
+        match = regex.Match(oSqlIgnoreBracket)
         While match.Success
-            oSqlIgnoreQuoatation = System.Text.RegularExpressions.Regex.Replace(oSqlIgnoreQuoatation, regex.ToString, Str.StringsMake(" ", match.Length))
-            match = regex.Match(oSqlIgnoreQuoatation)
+            oSqlIgnoreBracket = System.Text.RegularExpressions.Regex.Replace(oSqlIgnoreBracket, regex.ToString, Str.StringsMake(" ", match.Length))
+            match = regex.Match(oSqlIgnoreBracket)
         End While
 
-        intWhere = oSqlIgnoreQuoatation.InStrRev("WHERE")
+        intWhere = oSqlIgnoreBracket.InStrRev("WHERE")
         If intWhere > 0 Then
             sWhere = Str.TrimCRLF(oSql.Mid(intWhere, intGroup_By - intWhere))
         Else
             intWhere = intGroup_By
         End If
 
-        intFrom = oSqlIgnoreQuoatation.InStrRev("FROM")
+        intFrom = oSqlIgnoreBracket.InStrRev("FROM")
         ' Without FROM the statement is rejected and the clause fields are cleared.
         If intFrom = 0 Then
             Clear()
@@ -758,8 +757,6 @@ Public Class CSqlParser
         i = 0
 
         intEndSelect = strSelect.InStr(intStartSelect, ",")
-        ii = 0
-
         Do
             c = CApp.DB.GetDBCol
             If intEndSelect = 0 Then
@@ -790,7 +787,6 @@ Public Class CSqlParser
 
             intStartSelect = intEndSelect + 1
             intEndSelect = strSelect.InStr(intStartSelect, ",")
-            ii = ii + 1
 
             oCols.Add(c.ColumnName, c)
         Loop Until strSelect.IsSP
@@ -941,9 +937,9 @@ End Class
 Public Class CThread
     Public Sub New()
         oResult = New List(Of IAsyncResult)
-        oWait = False
+        bWait = False
     End Sub
-    Protected Property oWait As Boolean
+    Protected Property bWait As Boolean
     Protected Property oResult As List(Of IAsyncResult)
     Function Check() As Boolean
         ' New work should wait while more than 20 results are held (21 or more) or while Wait
@@ -951,7 +947,7 @@ Public Class CThread
         If oResult.Count > 20 Then
             Return False
         End If
-        If oWait = True Then
+        If bWait = True Then
             Return False
         End If
 
@@ -964,7 +960,7 @@ Public Class CThread
         oResult.Remove(oRes)
     End Sub
     Sub Wait()
-        oWait = True
+        bWait = True
         ' Blocks on each handle in order until all have finished. Results are not removed
         ' here; callers must Remove finished ones, or Check keeps returning False once more
         ' than 20 are held.
@@ -973,6 +969,6 @@ Public Class CThread
 
         Next
 
-        oWait = False
+        bWait = False
     End Sub
 End Class

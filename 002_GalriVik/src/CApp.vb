@@ -53,7 +53,7 @@ Public Class CApp
     End Function
 
     Public Shared Function OSUser() As String
-        Return Environment.UserName.ToString
+        Return Environment.UserName
     End Function
 
     Public Shared Function APPName() As String
@@ -106,7 +106,7 @@ Public Class CApp
             End If
             Return "Web"
         End If
-        Return My.Application.Info.DirectoryPath.ToString
+        Return My.Application.Info.DirectoryPath
     End Function
 
 #Region "デリート メニュー用"
@@ -453,7 +453,6 @@ Public Class CApp
             Return Nothing
         End If
 
-        Dim oFrm As New CLstwin
         'リストウィン検索
         Dim oP As CSqlParser
         oP = New CSqlParser(oSql, CSqlParser.enum_WithSchema.Yes)
