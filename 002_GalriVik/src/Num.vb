@@ -95,13 +95,13 @@ Public Class Num
 
 #Region "Public Shared関数:RoundUp、数値を切り上げる"
     Public Overloads Shared Function RoundUp(ByVal dValue As Double, Optional ByVal iDigits As Integer = 0) As Double
-        Dim iRate As Double = System.Math.Pow(10, iDigits)
+        Dim dRate As Double = System.Math.Pow(10, iDigits)
         ' Positives go up with Ceiling and negatives go down with Floor, both away from zero: 1.21
         ' with 1 gives 1.3 and -1.21 gives -1.3.
         If dValue > 0.0F Then
-            Return System.Math.Ceiling(dValue * iRate) / iRate
+            Return System.Math.Ceiling(dValue * dRate) / dRate
         Else
-            Return System.Math.Floor(dValue * iRate) / iRate
+            Return System.Math.Floor(dValue * dRate) / dRate
         End If
     End Function
     Public Overloads Function RoundUp(Optional ByVal iDigits As Integer = 0) As Double
@@ -111,13 +111,13 @@ Public Class Num
 #End Region
 
 #Region "Public Shared関数：数値をデータベース用の文字列に変換する"
-    Public Overloads Shared Function setDBNum(ByVal sSrc As Double) As String
+    Public Overloads Shared Function setDBNum(ByVal dSrc As Double) As String
         ' Zero, including negative zero, is written as 0. Other values use Double.ToString with
         ' the current culture.
-        If sSrc = 0 Then
+        If dSrc = 0 Then
             Return "0"
         End If
-        Return sSrc.ToString()
+        Return dSrc.ToString()
     End Function
     Public Overloads Function setDBNum() As String
         Return setDBNum(Val)
@@ -125,12 +125,12 @@ Public Class Num
 #End Region
 
 #Region "Public Shared関数:数値をデータベース用の文字列に変換する(NULL入り)"
-    Public Overloads Shared Function setDBNumNull(ByVal sSrc As Double) As String
-        If sSrc = 0 Then
+    Public Overloads Shared Function setDBNumNull(ByVal dSrc As Double) As String
+        If dSrc = 0 Then
             ' Zero maps to NULL, so a stored zero cannot be told apart from a missing value.
             Return "NULL"
         End If
-        Return sSrc.ToString()
+        Return dSrc.ToString()
     End Function
     Public Overloads Function setDBNumNull() As String
         Return setDBNumNull(Val)
@@ -143,9 +143,8 @@ Public Class Num
         Return oNum.Val
     End Operator
 
-    Public Overloads Shared Widening Operator CType(ByVal sNum As Double) As Num
-        Dim oTmp As New Num(sNum)
-        Return oTmp
+    Public Overloads Shared Widening Operator CType(ByVal dNum As Double) As Num
+        Return New Num(dNum)
     End Operator
 
     Public Overloads Shared Widening Operator CType(ByVal dFrom As Num) As Double
@@ -156,9 +155,9 @@ Public Class Num
 #Region "Public Shared関数:フォーマット()"
 
     Public Overloads Shared Function Fmt(ByVal wi_sSrc As Num, Optional ByVal wi_sFmt As String = "") As String
-        Dim w_sSrc As Double
+        Dim w_dSrc As Double
         Dim w_oFmt As Str
-        w_sSrc = New Num(wi_sSrc)
+        w_dSrc = New Num(wi_sSrc)
         w_oFmt = New Str(wi_sFmt)
         If w_oFmt.IsSP Then
             ' Blank or all-space formats fall back to "#,###", which gives "1,234,567" for 1234567
@@ -166,7 +165,7 @@ Public Class Num
             w_oFmt = "#,###"
         End If
 
-        Return w_sSrc.ToString(w_oFmt)
+        Return w_dSrc.ToString(w_oFmt)
     End Function
     Public Overloads Function Fmt(Optional ByVal wi_sFmt As String = "") As String
         Return Fmt(Val, wi_sFmt)

@@ -101,11 +101,11 @@ Public Class Str
 #Region "Public Shared関数:バイト数指定で文字列取得"
     Public Overloads Shared Function MidB(ByVal stTarget As Str, ByVal iStart As Integer _
                                         , Optional ByVal iByteSize As Integer = -1) As Str
-        Dim iEnc As System.Text.Encoding
+        Dim oEnc As System.Text.Encoding
         Dim btTarget() As Byte
 
-        iEnc = System.Text.Encoding.GetEncoding("Shift_JIS")
-        btTarget = iEnc.GetBytes(stTarget)
+        oEnc = System.Text.Encoding.GetEncoding("Shift_JIS")
+        btTarget = oEnc.GetBytes(stTarget)
 
         ' A size of -1 means up to the last byte: with 10 bytes and iStart 3, the size becomes 10
         ' - 3 + 1 = 8.
@@ -114,7 +114,7 @@ Public Class Str
         End If
         ' iStart is a 1-based byte position. A start or size outside the byte array makes
         ' GetString throw.
-        Return iEnc.GetString(btTarget, iStart - 1, iByteSize)
+        Return oEnc.GetString(btTarget, iStart - 1, iByteSize)
     End Function
 #End Region
 
@@ -138,15 +138,15 @@ Public Class Str
 #End Region
 #Region "Public Shared関数:指定バイト数分後ろから取得"
     Public Overloads Shared Function RightB(ByVal stTarget As Str, ByVal iByteSize As Integer) As Str
-        Dim iEnc As System.Text.Encoding
+        Dim oEnc As System.Text.Encoding
         Dim btTarget() As Byte
 
-        iEnc = System.Text.Encoding.GetEncoding("Shift_JIS")
-        btTarget = iEnc.GetBytes(stTarget)
+        oEnc = System.Text.Encoding.GetEncoding("Shift_JIS")
+        btTarget = oEnc.GetBytes(stTarget)
 
         ' Takes the last iByteSize bytes. A size larger than the byte count gives a negative
         ' index, and GetString throws.
-        Return iEnc.GetString(btTarget, btTarget.Length - iByteSize, iByteSize)
+        Return oEnc.GetString(btTarget, btTarget.Length - iByteSize, iByteSize)
     End Function
 #End Region
 
@@ -668,7 +668,7 @@ Public Class Str
 
 #Region "Public Shared関数:データベース用の文字列に変換する"
     Public Shared Function SetDBStrS(ByVal sSrc As Str) As Str
-        Dim w_sOrg As String = CType(setDBStr(sSrc, ""), Str)
+        Dim w_sOrg As String = setDBStr(sSrc, "")
         If sSrc.IsSP Then
             Return "' '"
         Else

@@ -13,20 +13,18 @@ Public Class CEnum
         Dim obj As Object = Activator.CreateInstance(we)
         'フィールド情報を取得
 
-        With New System.Object()
-            Dim Field As System.Reflection.FieldInfo
-            For Each Field In we.GetFields( _
-            System.Reflection.BindingFlags.Public Or   _
-            System.Reflection.BindingFlags.Static Or   _
-               System.Reflection.BindingFlags.GetField)
-                If Not wi = CInt(Field.GetValue(obj)) Then
-                    Continue For
-                End If
+        Dim Field As System.Reflection.FieldInfo
+        For Each Field In we.GetFields( _
+        System.Reflection.BindingFlags.Public Or   _
+        System.Reflection.BindingFlags.Static Or   _
+           System.Reflection.BindingFlags.GetField)
+            If Not wi = CInt(Field.GetValue(obj)) Then
+                Continue For
+            End If
 
-                'フィールドの名前を取得
-                Return Field.Name
-            Next Field
-        End With
+            'フィールドの名前を取得
+            Return Field.Name
+        Next Field
         Return ""
     End Function
 End Class
