@@ -162,14 +162,14 @@ Public Class CDic(Of TKEY, TVAL)
     ''' <remarks></remarks>
     Public Sub RemoveByIndex(ByVal Index As Integer)
         Me.RemoveAt(Index)
-        Dim sT As TKEY
+        Dim oKey As TKEY
         Dim item As KeyValuePair(Of TKEY, Integer)
         For Each item In p_oDic.ToList()
-            If item.Value = Index Then sT = item.Key
+            If item.Value = Index Then oKey = item.Key
             ' Later items moved up one place, so their keys follow them.
             If item.Value > Index Then p_oDic(item.Key) = item.Value - 1
         Next
-        p_oDic.Remove(sT)
+        p_oDic.Remove(oKey)
     End Sub
     ''' <summary>
     ''' キーの存在をチェック

@@ -144,13 +144,13 @@ Public Class CFile
         ' The bound is the upper index, so this buffer holds 1001 bytes; only this prefix decides
         ' the encoding.
         Dim aryByt(pC_iPreLoadByteCount) As Byte
-        Dim iErrLoad As Integer = wfs.Read(aryByt, 0, aryByt.Length)
+        Dim iLoadLen As Integer = wfs.Read(aryByt, 0, aryByt.Length)
         wfs.Close()
 
-        ' For an empty file iErrLoad is 0, giving a zero-length array, so GetCode returns Nothing
+        ' For an empty file iLoadLen is 0, giving a zero-length array, so GetCode returns Nothing
         ' and Encoding.Default is used.
-        Dim aryCS(iErrLoad - 1) As Byte '()を宣言するときは要素数iErrサイズで
-        Array.Copy(aryByt, aryCS, iErrLoad)
+        Dim aryCS(iLoadLen - 1) As Byte '()を宣言するときは要素数iLoadLenサイズで
+        Array.Copy(aryByt, aryCS, iLoadLen)
         '= 取得したバイトを新しく作ったaryCSに戻す（いきなりReDimで０はだめ）
         Dim enc = GetCode(aryCS)
         If enc Is Nothing Then

@@ -18,7 +18,7 @@ Public Class CMsg
 
 
     Private Shared p_sCmnMsg As Str
-    Private Shared p_iMsgLevel As Enum_ErrLevel
+    Private Shared p_eMsgLevel As Enum_ErrLevel
 
     Public Shared Sub Warning(ByRef msg As String)
 
@@ -147,10 +147,10 @@ Public Class CMsg
     Public Shared Function Question(ByRef msg As String, Optional ByRef defaultbutton As Enum_DefultBtn = Enum_DefultBtn.Yes) As Boolean
         Dim iBtn As Integer
         If defaultbutton = Enum_DefultBtn.Yes Then
-            iBtn = 0
+            iBtn = MsgBoxStyle.DefaultButton1
         Else
-            ' 256 is MsgBoxStyle.DefaultButton2, making Cancel the default button.
-            iBtn = 256
+            ' Cancel is the default button.
+            iBtn = MsgBoxStyle.DefaultButton2
         End If
 
         CApp.NoWait()
@@ -166,11 +166,11 @@ Public Class CMsg
     End Function
 
     'メッセージの登録 1件まで
-    Public Shared Sub SetMsg(ByRef w_sBuff As String, Optional ByRef wi_iMsgLevel As Enum_ErrLevel = Enum_ErrLevel.Info)
+    Public Shared Sub SetMsg(ByRef w_sBuff As String, Optional ByRef wi_eMsgLevel As Enum_ErrLevel = Enum_ErrLevel.Info)
 
         ' Holds a single process-wide message; a second call replaces the first.
         p_sCmnMsg = New Str(w_sBuff)
-        p_iMsgLevel = wi_iMsgLevel
+        p_eMsgLevel = wi_eMsgLevel
 
     End Sub
 
@@ -186,7 +186,7 @@ Public Class CMsg
     Public Shared Sub ClearMsg()
 
         p_sCmnMsg = Nothing
-        p_iMsgLevel = Enum_ErrLevel.Info
+        p_eMsgLevel = Enum_ErrLevel.Info
 
     End Sub
 
@@ -201,13 +201,13 @@ Public Class CMsg
         ' The stored message is not cleared here, so calling DispMsg twice shows and logs it
         ' twice.
         If Not p_sCmnMsg.IsSP() Then
-            If p_iMsgLevel = Enum_ErrLevel.Info Then
+            If p_eMsgLevel = Enum_ErrLevel.Info Then
                 CMsg.Info(p_sCmnMsg)
-            ElseIf p_iMsgLevel = Enum_ErrLevel.Warning Then
+            ElseIf p_eMsgLevel = Enum_ErrLevel.Warning Then
                 CMsg.Warning(p_sCmnMsg)
-            ElseIf p_iMsgLevel = Enum_ErrLevel.Error_enum Then
+            ElseIf p_eMsgLevel = Enum_ErrLevel.Error_enum Then
                 CMsg.Errors(p_sCmnMsg)
-            ElseIf p_iMsgLevel = Enum_ErrLevel.Critical Then
+            ElseIf p_eMsgLevel = Enum_ErrLevel.Critical Then
                 CMsg.Critical(p_sCmnMsg)
             Else
                 CMsg.Info(p_sCmnMsg)
