@@ -83,7 +83,6 @@ Public Class CConvexHull
                 ' line. src (0,0), dst (2,2), oP (0,2): A = 1, C = 2, srcC = 0, (x, y) = (-1, 1),
                 ' distance √2.
                 Dim A As Double = (dst.Y - src.Y) / (dst.X - src.X)  ' 傾き
-                Dim B As Double = src.Y - A * src.X
                 Dim C As Double = oP.Y - A * oP.X
                 Dim srcC As Double = src.Y + (src.X / A)
 
@@ -91,13 +90,7 @@ Public Class CConvexHull
                 Dim x As Double = (A * (-C + srcC)) / (1 + tmp)
                 Dim y As Double = (C + tmp * srcC) / (1 + tmp)
 
-                ' 垂線の座標 
-                Dim pEx As New CPoint
-                pEx.X = CInt(Num.Round(x, 0))
-                pEx.Y = CInt(Num.Round(y, 0))
-                '--
-
-                ' <sld>から<pEx>の距離を求める
+                ' <sld>から垂線の座標(x, y)までの距離を求める
                 dDistance = CMath.distance(src.X, src.Y, x, y)
 
             End If
@@ -241,10 +234,6 @@ Public Class CConvexHull
             If IsNothing(oP) Then
                 iCntP += 1
             Else
-                ' Points内を検索
-                Dim iSrcP As Integer = m_faces.Count - 1
-
-                ' SrcPをおいていったん
                 m_faces.Insert(iCntP, oP)
             End If
         End While

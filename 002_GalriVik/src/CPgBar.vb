@@ -16,7 +16,6 @@ Public Class CPgBar
     ''' メインのプログレスバー　コントロール
     ''' </summary>
     ''' <remarks></remarks>
-    Private oPgBar As System.Windows.Forms.ProgressBar
 
 
     ''' <summary>
