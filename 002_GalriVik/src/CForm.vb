@@ -149,7 +149,7 @@ Public Class CForm
     End Sub
 
     Protected Overrides Sub OnKeyDown(ByVal e As System.Windows.Forms.KeyEventArgs)
-        Dim iTmp, iFNum, iFuncID As Integer '作業バッファ,FUNC番号,実行する機能番号
+        Dim iTmp, iFNum As Integer '作業バッファ,FUNC番号
 
         oLastKey = e.KeyCode
         oLastCtl = Me.ActiveControl
@@ -313,7 +313,7 @@ Public Class CForm
             oWk2.Add(oCtl)
         Next oCtl
 
-        Dim iSize, iTmp As Integer
+        Dim iTmp As Integer
         For Each oStru As KeyValuePair(Of Integer, SortedList(Of String, List(Of Control))) In oWkAll
             oWk2L = oStru.Value
             oWk2 = New List(Of Control)
@@ -342,10 +342,6 @@ Public Class CForm
         For Each oCtl As Control In Me.GetAllControls(Nothing)
             If Not TypeOf oCtl Is IBaseCtl Then
                 oCtl.CausesValidation = False
-            Else
-                iTmp = Me.oCmdF.FindIndex(oCtl)
-                If iTmp >= 0 Then
-                End If
             End If
         Next oCtl
 
@@ -392,28 +388,28 @@ Public Class CForm
 
         ' The ratio is taken against the 1024x768 design size. For example, 1280 wide gives
         ' 1.25.
-        Dim bDX = oDeviceInfo.DX / pC_iDesignSize_H
-        Dim bDY = oDeviceInfo.DY / pC_iDesignSize_V
+        Dim dDX = oDeviceInfo.DX / pC_iDesignSize_H
+        Dim dDY = oDeviceInfo.DY / pC_iDesignSize_V
 
         ' Only the width is compared, so a display 1024 wide is never scaled.
         If oDeviceInfo.DX = pC_iDesignSize_H Then
             Exit Sub
         End If
 
-        Me.Width = Me.Width * bDX
-        Me.Height = Me.Height * bDY
+        Me.Width = Me.Width * dDX
+        Me.Height = Me.Height * dDY
 
         Dim oRect As Drawing.Rectangle
-        Dim bFont As Single
+        Dim dFont As Single
         Dim oFont As Drawing.Font
         ' Only the form's direct children are moved. Nested controls keep their bounds
         ' relative to their container.
         For Each oCtl In Me.Controls
             oRect = oCtl.Bounds
-            oRect.X = oRect.X * bDX
-            oRect.Y = oRect.Y * bDY
-            oRect.Width = oRect.Width * bDX
-            oRect.Height = oRect.Height * bDY
+            oRect.X = oRect.X * dDX
+            oRect.Y = oRect.Y * dDY
+            oRect.Width = oRect.Width * dDX
+            oRect.Height = oRect.Height * dDY
             oCtl.Bounds = oRect
 
             If Not (TypeOf oCtl Is System.Windows.Forms.Label Or TypeOf oCtl Is System.Windows.Forms.VScrollBar Or TypeOf oCtl Is System.Windows.Forms.HScrollBar _
@@ -423,8 +419,8 @@ Public Class CForm
                 oFont = oCtl.Font
                 ' Fonts grow by the same factor, so 9pt at 1.25 becomes 11.25pt. Labels,
                 ' scroll bars and picture boxes keep their fonts.
-                bFont = oFont.SizeInPoints * bDX
-                oCtl.Font = New Drawing.Font(oFont.Name, bFont, oFont.Style, oFont.Unit)
+                dFont = oFont.SizeInPoints * dDX
+                oCtl.Font = New Drawing.Font(oFont.Name, dFont, oFont.Style, oFont.Unit)
 
             End If
 
