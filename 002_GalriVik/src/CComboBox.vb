@@ -225,11 +225,11 @@ Public Class CComboBox
 
         Public Function Clone() As Object Implements System.ICloneable.Clone
 
-            Dim olbl As New CCmbItem()
-            olbl.code = Me.code
-            olbl.name = Me.name
+            Dim oRet As New CCmbItem()
+            oRet.code = Me.code
+            oRet.name = Me.name
 
-            Return olbl
+            Return oRet
         End Function
 
     End Class

@@ -407,7 +407,7 @@ Public Class CDateTimePicker
   ''' <param name="sSQL">存在チェックのSQL文</param>
   ''' <remarks>作成情報</remarks>
   Public Overloads Sub Init(ByVal sSQL As String)
-    Me.Init(New CCheck(CType(Me, IBaseCtl), sSQL, "コードが無効です。", Nothing))
+    Me.Init(New CCheck(Me, sSQL, "コードが無効です。", Nothing))
   End Sub
 
   ''' <summary>
@@ -416,7 +416,7 @@ Public Class CDateTimePicker
   ''' <param name="wi_delCheckFunc">自前チェック内容</param>
   ''' <remarks>作成情報</remarks>
   Public Overloads Sub Init(ByVal wi_delCheckFunc As del_CCheck_CheckFunc)
-    Me.Init(New CCheck(CType(Me, IBaseCtl), wi_delCheckFunc, "コードが無効です。", Nothing))
+    Me.Init(New CCheck(Me, wi_delCheckFunc, "コードが無効です。", Nothing))
   End Sub
 #End Region
 

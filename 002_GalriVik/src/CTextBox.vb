@@ -345,24 +345,24 @@ Public Class CTextBox
         ' Each call adds a new button, so Init should run once and only after sSelectSQL is set.
         If Not IsNothing(Me.sSelectSQL) And Not Str.IsSP(Me.sSelectSQL) Then
             'SQL選択がある場合　コードクリックボタンを作成
-            Dim oCarctl As New CButton
-            oCarctl.oImage = My.Resources.書類
+            Dim oSelectCDBtn As New CButton
+            oSelectCDBtn.oImage = My.Resources.書類
             ' The button sits at the right edge inside the box and is centered vertically. For
             ' example, a client height of 20 and an image height of 16 give a top of 2.
-            oCarctl.Left = Me.ClientRectangle.Width - oCarctl.oImage.Width
+            oSelectCDBtn.Left = Me.ClientRectangle.Width - oSelectCDBtn.oImage.Width
 
-            Dim iTop As Integer = (Me.ClientRectangle.Height - oCarctl.oImage.Height) / 2
+            Dim iTop As Integer = (Me.ClientRectangle.Height - oSelectCDBtn.oImage.Height) / 2
             If iTop < 0 Then iTop = 0
-            oCarctl.Top = iTop
+            oSelectCDBtn.Top = iTop
 
-            oCarctl.Name = Me.Name & "_SelectCDbtn"
+            oSelectCDBtn.Name = Me.Name & "_SelectCDbtn"
 
-            oCarctl.Cursor = Cursors.Arrow
-            oCarctl.TabStop = False
+            oSelectCDBtn.Cursor = Cursors.Arrow
+            oSelectCDBtn.TabStop = False
 
 
-            AddHandler oCarctl.Click, AddressOf evthdl_SelectCDClick
-            Me.Controls.Add(oCarctl)
+            AddHandler oSelectCDBtn.Click, AddressOf evthdl_SelectCDClick
+            Me.Controls.Add(oSelectCDBtn)
         End If
     End Sub
 
@@ -415,7 +415,7 @@ Public Class CTextBox
     Public Sub Init(ByVal sSQL As String, Optional ByVal woNameCtl As IBaseCtl = Nothing)
         ' The check is built from the SQL with a fixed error message. The name control is kept
         ' only when it is a CLabel.
-        Dim oCCheck As New CCheck(Me, CStr(sSQL), "コードが無効です。", woNameCtl)
+        Dim oCCheck As New CCheck(Me, sSQL, "コードが無効です。", woNameCtl)
         Init(oCCheck)
 
         If TypeOf woNameCtl Is CLabel Then
@@ -684,7 +684,7 @@ Public Class CTextBox
                 Case enum_CBaseCtl_StrType.Date_enum, enum_CBaseCtl_StrType.EDate, enum_CBaseCtl_StrType.Num
                     Return Str.RmSym(Me.Text)
                 Case Else
-                    Return CStr(Me.Text)
+                    Return Me.Text
             End Select
         End Get
         Set(ByVal value As Str)
@@ -770,13 +770,10 @@ Public Class CTextBox
     ''' </summary>
     ''' <remarks></remarks>
     Public Sub SelectCD()
-        Dim oDB As New CSql
         'SQLが無い場合終了
         If sSelectSQL.IsSP Then
             Exit Sub
         End If
-        Dim oLstwin As New CLstwin
-
         ' When the SQL cannot be parsed, no list is shown and nothing is reported.
         Dim oParser As New CSqlParser(sSelectSQL, CSqlParser.enum_WithSchema.Yes)
         If Not oParser.bSuccess Then
@@ -814,9 +811,9 @@ Public Class CTextBox
         'Selectされた時
         If Str.IsSP(sSelectCodeName) Then
             'コード名称が存在しない場合　１件目をコードとする
-            Me.sBufferValue = CStr(oLstWinSel.oSelectedItem.Itembyindex(0))
+            Me.sBufferValue = oLstWinSel.oSelectedItem.Itembyindex(0)
         Else
-            Me.sBufferValue = CStr((oLstWinSel.oSelectedItem(sSelectCodeName)))
+            Me.sBufferValue = oLstWinSel.oSelectedItem(sSelectCodeName)
         End If
 
         ' The value was formatted by sBufferValue before this point. It is then checked at once,
