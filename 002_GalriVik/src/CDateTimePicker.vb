@@ -248,11 +248,10 @@ Public Class CDateTimePicker
   End Sub
 
   Protected Overrides Sub OnKeyDown(ByVal e As System.Windows.Forms.KeyEventArgs)
-    ' 96 to 105 are Keys.NumPad0 to NumPad9, and 48 to 57 are Keys.D0 to D9. And binds tighter
-    ' than Or, so these are two range tests. A digit typed into an empty field first fills in the
-    ' current date and time, so the base handles the key against a visible date.
-    If _isNull AndAlso (96 <= e.KeyCode And e.KeyCode <= 105 _
-      Or 48 <= e.KeyCode And e.KeyCode <= 57) Then
+    ' And binds tighter than Or, so these are two range tests. A digit typed into an empty field
+    ' first fills in the current date and time, so the base handles the key against a visible date.
+    If _isNull AndAlso (Keys.NumPad0 <= e.KeyCode And e.KeyCode <= Keys.NumPad9 _
+      Or Keys.D0 <= e.KeyCode And e.KeyCode <= Keys.D9) Then
       Me.Value = Now.ToString() 'If a numeric key is pressed and the value is null, set it back to the default Value.
     End If
     MyBase.OnKeyDown(e)
@@ -351,8 +350,8 @@ Public Class CDateTimePicker
         Me.Enabled = True
         ' Unlocking restores the colours held in oAttribute, not the ones in effect before
         ' locking.
-        Me.ForeColor = CType(oAttribute, CBaseCtl_CtlAttribute).oOrgFColor
-        Me.BackColor = CType(oAttribute, CBaseCtl_CtlAttribute).oOrgBColor
+        Me.ForeColor = oAttribute.oOrgFColor
+        Me.BackColor = oAttribute.oOrgBColor
       End If
     End Set
   End Property

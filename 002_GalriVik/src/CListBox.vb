@@ -84,7 +84,7 @@ Public Class CListBox
         Dim oFrm As Form = Me.FindForm()
         ' Only a CForm host records this as its last entered control; other forms are left alone.
         If TypeOf (oFrm) Is CForm Then
-            DirectCast(oFrm, CForm).oLastCtl = DirectCast(Me, Control)
+            DirectCast(oFrm, CForm).oLastCtl = Me
         End If
     End Sub
 
@@ -190,10 +190,9 @@ Public Class CListBox
             ' outside it.
             Dim dragRect As Rectangle = New Rectangle(e.X - SystemInformation.DragSize.Width \ 2, e.Y - SystemInformation.DragSize.Height \ 2, SystemInformation.DragSize.Width, SystemInformation.DragSize.Height)
 
-            Dim result As DragDropEffects
             If Not dragRect.Contains(Me.mouseDownPoint) AndAlso dragDropSourceItemIndex <> -1 Then
                 Dim itemData As DragDropItemData = New DragDropItemData(dragDropSourceItemIndex)
-                result = Me.DoDragDrop(itemData, DragDropEffects.Move)
+                Me.DoDragDrop(itemData, DragDropEffects.Move)
             End If
         End If
         MyBase.OnMouseMove(e)
