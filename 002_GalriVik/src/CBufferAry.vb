@@ -120,16 +120,16 @@ Public Class CBufferAry
         Return iRowCnt
     End Function
     Sub RedimBuff(ByVal iMaxBuff As Integer)
-        Dim CColAry As CColAry
-        For Each CColAry In oCol
-            CColAry.RedimBuff(iMaxBuff)
+        Dim oColAry As CColAry
+        For Each oColAry In oCol
+            oColAry.RedimBuff(iMaxBuff)
         Next
         iRowCnt = iMaxBuff
     End Sub
     Sub Clear()
-        Dim CColAry As CColAry
-        For Each CColAry In oCol
-            CColAry.Clear()
+        Dim oColAry As CColAry
+        For Each oColAry In oCol
+            oColAry.Clear()
         Next
         MyBase.Clear()
         ' 0 rows: addrow then starts at index 0, and getDataTable adds no rows.
@@ -138,46 +138,46 @@ Public Class CBufferAry
         p_oDeletedDt = Nothing
     End Sub
     Sub BuffToScn(ByVal iCtlIndex As Integer, ByVal iBuffIndex As Integer)
-        Dim CColAry As CColAry
-        For Each CColAry In oCol
-            CColAry.setCtlFromBuffer(iCtlIndex, iBuffIndex)
+        Dim oColAry As CColAry
+        For Each oColAry In oCol
+            oColAry.setCtlFromBuffer(iCtlIndex, iBuffIndex)
         Next
         ' The event fires after every control is filled, so handlers see the finished line.
         OnBuffToScn(iBuffIndex, iCtlIndex)
     End Sub
     Sub ScnToBuff(ByVal iCtlIndex As Integer, ByVal iBuffIndex As Integer)
-        Dim CColAry As CColAry
-        For Each CColAry In oCol
-            CColAry.setBufferFromCtl(iCtlIndex, iBuffIndex)
+        Dim oColAry As CColAry
+        For Each oColAry In oCol
+            oColAry.setBufferFromCtl(iCtlIndex, iBuffIndex)
             ' The expression groups as (A And B) AndAlso C, so the row lookup runs only when the
             ' row exists. Buffer rows past the end of oDt stay buffer-only.
-            If Not Str.IsSP(CColAry.sDBColName) And oDt.Rows.Count >= iBuffIndex + 1 _
-                    AndAlso oDt.Rows.Item(iBuffIndex).Item(CColAry.sDBColName).ToString <> CColAry.sBufferVal(iBuffIndex) Then
-                oDt(CColAry.sDBColName, iBuffIndex) = CColAry.sBufferVal(iBuffIndex)
+            If Not Str.IsSP(oColAry.sDBColName) And oDt.Rows.Count >= iBuffIndex + 1 _
+                    AndAlso oDt.Rows.Item(iBuffIndex).Item(oColAry.sDBColName).ToString <> oColAry.sBufferVal(iBuffIndex) Then
+                oDt(oColAry.sDBColName, iBuffIndex) = oColAry.sBufferVal(iBuffIndex)
             End If
         Next
         OnScnToBuff(iBuffIndex, iCtlIndex)
     End Sub
     Sub getBuffFromDB(ByVal iBuffIndex As Integer)
-        Dim CColAry As CColAry
-        For Each CColAry In oCol
-            CColAry.setBufferFromDB(iBuffIndex)
+        Dim oColAry As CColAry
+        For Each oColAry In oCol
+            oColAry.setBufferFromDB(iBuffIndex)
         Next
         OnGetBuffFromDB(iBuffIndex)
     End Sub
     Function ValidBuff(ByVal iBuffIndex As Integer) As Boolean
-        Dim CColAry As CColAry
+        Dim oColAry As CColAry
         ValidBuff = False
-        For Each CColAry In oCol
+        For Each oColAry In oCol
             ' A column buffer shorter than iBuffIndex makes the row count as empty.
-            If CColAry.sBuffer.Length - 1 < iBuffIndex Then
+            If oColAry.sBuffer.Length - 1 < iBuffIndex Then
                 '画面上のコントロールがバッファにない
                 ValidBuff = False
                 Exit For
             End If
             ' One non-blank column is enough to make the row valid. Handlers of evt_ValidBuff get
             ' the result ByRef and may change it.
-            If Not Str.IsSP(CColAry.sBufferVal(iBuffIndex)) Then
+            If Not Str.IsSP(oColAry.sBufferVal(iBuffIndex)) Then
                 ValidBuff = True
                 Exit For
             End If
@@ -185,13 +185,13 @@ Public Class CBufferAry
         OnValidBuff(iBuffIndex, ValidBuff)
     End Function
     Function ValidLine(ByVal iCtlIndex As Integer) As Boolean
-        Dim CColAry As CColAry
+        Dim oColAry As CColAry
         ValidLine = False
-        For Each CColAry In oCol
+        For Each oColAry In oCol
             ' Columns without a control are skipped, so only on-screen values decide.
-            If IsNothing(CColAry.oCtl) Then
+            If IsNothing(oColAry.oCtl) Then
                 'コントロールにはない
-            ElseIf Not Str.IsSP(CColAry.sCtlVal(iCtlIndex)) Then
+            ElseIf Not Str.IsSP(oColAry.sCtlVal(iCtlIndex)) Then
                 ValidLine = True
                 Exit For
             End If
@@ -199,9 +199,9 @@ Public Class CBufferAry
         OnValidLine(iCtlIndex, ValidLine)
     End Function
     Sub CopyBuff(ByVal iFromIndex As Integer, ByVal iToIndex As Integer)
-        Dim CColAry As CColAry
-        For Each CColAry In oCol
-            CColAry.sBufferVal(iToIndex) = CColAry.sBufferVal(iFromIndex)
+        Dim oColAry As CColAry
+        For Each oColAry In oCol
+            oColAry.sBufferVal(iToIndex) = oColAry.sBufferVal(iFromIndex)
         Next
     End Sub
     Overloads Sub AddCol(ByVal ID As Integer, _
@@ -228,11 +228,10 @@ Public Class CBufferAry
                          Optional ByVal oCtl As CCtlAry = Nothing, _
                          Optional ByVal DBColName As String = "", _
                          Optional ByVal weDBAttribute As CCol.enum_DBAttribute = CCol.enum_DBAttribute.DBUpdateable)
-        Dim i As Integer = wiID
         If Not oColData.ContainsKey(wiID) Then
-            oColData.Add(i, ColName)
+            oColData.Add(wiID, ColName)
         End If
-        AddCol(i, oCtl, DBColName, weDBAttribute)
+        AddCol(wiID, oCtl, DBColName, weDBAttribute)
     End Sub
     Overloads Sub AddCol(ByVal ColName As String, _
                          Optional ByVal oCtl As CCtlAry = Nothing, _
@@ -438,7 +437,7 @@ Public Class CBufferAry
             'Delete文の末尾に;が入る
             iSqlLastRowStartPoint = oDelSql.InStrRev(vbCrLf)
             oDelSql.Left(iSqlLastRowStartPoint - 1)
-            ocmd.CommandText = CStr(oDelSql)
+            ocmd.CommandText = oDelSql
             oD.DeleteCommand = ocmd
 
             '-----------------------------
@@ -598,7 +597,6 @@ Public Class CBufferAry
         For Each oCa In Me.oCol
             If Str.IsSP(oCa.sDBColName) Then Continue For
             i = Me.oDt.Columns.Item(oCa.sDBColName).MaxLength
-            If IsNothing(i) Then Continue For
             ' MaxLength is -1 when the column has no limit, so only positive lengths reach the
             ' controls.
             If i > 0 Then

@@ -325,7 +325,6 @@ Public Class CIForm
         For Each col As CCol In oCol
             If Str.IsSP(col.sDBColName) Then Continue For
             Dim wi As Integer = oDt.Columns(col.sDBColName).MaxLength
-            If IsNothing(wi) Then Continue For
             ' DataColumn.MaxLength is -1 when no limit is known, so only positive lengths reach
             ' the control.
             If wi > 0 Then
