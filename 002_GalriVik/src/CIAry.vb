@@ -484,8 +484,6 @@ Public Class CIAry
         Dim wCtlCheck As CCtlAryCheckbox
         Dim wChk As CCheckBox
         Dim wiCtIndex As Integer
-        Dim wLine As List(Of System.Windows.Forms.Control)
-        Dim wwiCtlAry As CCtlAry
         Dim wstr As String
 
         If IsNothing(oPrm.oCtls) Then
@@ -785,12 +783,6 @@ Public Class CIAry
             woCont.oBodyCtl.Visible = False
         Next
 
-        For wiCt = 0 To Me.iLines - 1
-            wLine = New List(Of Control)
-            For Each woCtlAry In Me.oCol
-                wLine.Add(Me.oCol.Item(woCtlAry.sBaseName).Item(wiCt))
-            Next
-        Next
         For Each wParm In oPrm.oCtls
             If TypeOf wParm.oBodyCtl Is CTextBox Then
                 wTxt = CType(wParm.oBodyCtl, CTextBox)
@@ -806,8 +798,7 @@ Public Class CIAry
             ElseIf TypeOf wParm.oBodyCtl Is CDateTimePicker Then
             End If
         Next
-        wwiCtlAry = Me.oCol.Item(Me.oColnum.Item(Me.oColnum.Count - 1))
-        Me.oLastCtl = wwiCtlAry
+        Me.oLastCtl = Me.oCol.Item(Me.oColnum.Item(Me.oColnum.Count - 1))
         'cbufary生成時に列情報名を設定
         Me.oBuffer = New CBufferAry(oPrm.eColEnum, oPrm.eDeleteMode)
         Me.oBuffer.eUpdateMode = oPrm.eUpdateMode
@@ -891,14 +882,12 @@ Public Class CIAry
         ' widened from 80 to 100 moves every later column and title 20 pixels right.
         Dim wiRD As Integer = sender.Width - CType(Me.oCol.Item(wsCtlName).oCol.Item(0), Control).Width
         Dim wlstWidth(0) As Integer
-        Dim widef As Integer = ibase
         wlstWidth(0) = sender.Width
         ' The columns that follow without a title of their own are under the same title.
         For wi = ibase + 1 To Me.oColnum.Count - 1
             If Me.oTitle.ContainsKey(Me.oColCtlParm.Item(Me.oColnum.Item(wi)).sColName) Then
                 Exit For
             End If
-            widef = ibase
             ReDim Preserve wlstWidth(wlstWidth.Length)
             wlstWidth(wlstWidth.Length - 1) = Me.oCol.Item(Me.oColnum.Item(wi)).Width
         Next
@@ -952,7 +941,7 @@ Public Class CIAry
     ''' <seealso cref="CLabel.evt_SortOrderChanged"></seealso>
     ''' </remarks>
     Protected Sub evthdl_TitleLabel_SortOrderChanged(ByVal sender As CLabel)
-        With CType(sender, CLabel)
+        With sender
             If Not .bSortable Then
                 Exit Sub
             End If
@@ -985,8 +974,7 @@ Public Class CIAry
             End With
         Next
         wDV.Sort = If(wsCriteria = "", pC_sReadOrderColname, wsCriteria)
-        Dim wdt2 As New DataTable
-        wdt2 = wDV.ToTable
+        Dim wdt2 As DataTable = wDV.ToTable
         Me.oRawData = wdt2
         Me.oBuffer.setDataTable(wdt2)
         Me.ReDisp()
@@ -1012,14 +1000,11 @@ Public Class CIAry
     ''' stays on the old row and no new row is added.
     ''' </summary>
     Private Sub evthdl_Enter(ByVal sender As CCtlAry, ByVal e As CCtlAry_EventArgs)
-        Dim wIBuffMax As Integer
         Dim wIScnLine As Integer
 
         If Not Me.bProcessFlg Then
             Exit Sub
         End If
-
-        wIBuffMax = Me.oBuffer.getMaxBuff
 
         wIScnLine = e.iIndex
         Me.WriteBuff()
@@ -1052,16 +1037,15 @@ Public Class CIAry
     Private Sub evthdl_KeyPress(ByVal sender As CCtlAry, ByVal ind As CCtlAry_EventArgs, ByVal e As System.Windows.Forms.KeyPressEventArgs)
 
         Dim wbEndchk As Boolean = False
-        Dim witemp As Boolean
         Dim wbflg As Boolean
         Dim wiIndex As Integer
         If Not Me.bProcessFlg Then
             Exit Sub
         End If
         wiIndex = ind.iIndex
-        ' Only Enter (Chr(13)) and Tab (Chr(9)) are swallowed. Any other key goes to AddNewLine,
+        ' Only Enter and Tab are swallowed. Any other key goes to AddNewLine,
         ' so typing into the blank row creates its buffer row.
-        If e.KeyChar = Chr(13) Or e.KeyChar = Chr(9) Then
+        If e.KeyChar = ControlChars.Cr Or e.KeyChar = ControlChars.Tab Then
             wbEndchk = True
         End If
         If Not wbEndchk Then
@@ -1094,8 +1078,7 @@ Public Class CIAry
                 Exit Sub
             End If
             ' False stops Disp from calling ChangeRow, because focus is set explicitly below.
-            witemp = Me.Disp(Me.iCurDspTopLine + 1, False)
-            If Not witemp Then
+            If Not Me.Disp(Me.iCurDspTopLine + 1, False) Then
                 Exit Sub
             End If
             Me.SetFocusLine(Me.iLines - 1)
@@ -1823,7 +1806,6 @@ OnGotLine:
 
             Next
         End If
-        Return
     End Sub
     Public Function Update() As Boolean
         ' Saving happens only after Check has passed.
