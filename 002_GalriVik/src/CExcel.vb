@@ -220,8 +220,7 @@ Public Class CExcel
         p_bWorkBookOpend = False
 
         If w_eCreateObj = Enum_InitArg.CreateObj Then
-            Dim b As Boolean = CreateObj()
-            If Not b Then Return False
+            If Not CreateObj() Then Return False
         End If
 
         Return True
@@ -933,8 +932,6 @@ Public Class CExcel
                 sword = Str.Left(sword, Str.Len(sword) - 1)
                 oResult = oExcel.oSectionCurrentLoc(sword)
             ElseIf Left(sSrc, 1) = "R" Then
-                Dim sExp As String
-                sExp = Str.GetRegExp(sSrc, "R[0-9]+C[0-9]+")
                 oResult.SetR1C1(sSrc)
             End If
             Return oResult

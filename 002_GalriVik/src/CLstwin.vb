@@ -114,7 +114,6 @@ Public Class CLstwin
         'ヘッダー作成
         Const piHeaderHeight As Integer = 30
         Dim oICtlPrms As New CIAry_Parameters
-        Dim iTopPos As Integer = 0 'コントロールのトップポジションを設定
         '-----------------------------------------------------------------------------
         'ヘッダー部のコントロール作成
         '-----------------------------------------------------------------------------
@@ -390,9 +389,9 @@ Public Class CLstwin
     Private Sub p_oIAry_evt_IAry_LeaveLine(ByVal sender As GalriVik.CIAry, ByVal iLine As Integer) Handles p_oIAry.evt_LeaveLine
         For Each oCtlAryClm As CCtlAry In oIAry.oCol
             Dim oCtlAry As CCtlAryLabel = CType(oCtlAryClm, CCtlAryLabel)
-            Dim CLabel As CLabel = oCtlAry.item(iLine)
-            CLabel.BackColor = CLabel.oAttribute.oOrgBColor
-            CLabel.ForeColor = CLabel.oAttribute.oOrgFColor
+            Dim oLabel As CLabel = oCtlAry.item(iLine)
+            oLabel.BackColor = oLabel.oAttribute.oOrgBColor
+            oLabel.ForeColor = oLabel.oAttribute.oOrgFColor
 
         Next
     End Sub
