@@ -627,10 +627,9 @@ Public Class CDates
     ''' <returns>年月日を返す</returns>
     ''' <remarks></remarks>
     Public Shared Function Calc(ByVal wwi_sYMD As CDates, ByVal wi_sAddTani As String, ByVal wi_iAddNum As Integer) As CDates
-        Dim wCalendar As System.Globalization.Calendar = System.Globalization.CultureInfo.InvariantCulture.Calendar  '現在の暦法
-        Dim iY As Str
-        Dim iM As Str
-        Dim iD As Str
+        Dim sY As Str
+        Dim sM As Str
+        Dim sD As Str
         Dim bFlg As Boolean
         Dim bdayFlg As Boolean '日指定がないときTrue
         Dim wi_sYMD As New Str(wwi_sYMD.sStr)
@@ -641,26 +640,25 @@ Public Class CDates
         ' Only the character at position 5 decides between the slash and digit layouts.
         If wi_sYMD.Mid(5, 1) = "/" Then
             bFlg = True
-            iY = wi_sYMD.Left(4)
-            iM = wi_sYMD.Mid(6, 2)
-            iD = wi_sYMD.Mid(9, 2)
+            sY = wi_sYMD.Left(4)
+            sM = wi_sYMD.Mid(6, 2)
+            sD = wi_sYMD.Mid(9, 2)
         Else '/なし
             bFlg = False
-            iY = wi_sYMD.Left(4)
-            iM = wi_sYMD.Mid(5, 2)
-            iD = wi_sYMD.Mid(7, 2)
+            sY = wi_sYMD.Left(4)
+            sM = wi_sYMD.Mid(5, 2)
+            sD = wi_sYMD.Mid(7, 2)
         End If
         ' A year-month input gets day 1 for the arithmetic and comes back without a day in the
         ' same layout, so "200701" plus 1 "M" gives "200702".
-        If Str.IsSP(iD) Then
-            iD = "01" '空のときは１日をセット
+        If Str.IsSP(sD) Then
+            sD = "01" '空のときは１日をセット
             bdayFlg = True
         End If
         Dim wDate As Date
         ' DateSerial rolls out-of-range parts forward instead of throwing, so 2007/02/31 becomes
         ' 2007/03/03 before any shifting.
-        wDate = DateSerial(iY, iM, iD)
-        Dim wSpan As New TimeSpan
+        wDate = DateSerial(sY, sM, sD)
         Select Case UCase(wi_sAddTani)
             Case "M"
                 ' AddMonths and AddYears clamp to the end of a shorter month, so 2007/01/31 plus

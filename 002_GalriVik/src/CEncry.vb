@@ -66,7 +66,7 @@ Public Class CEncry
     End Function
     Shared Function Decode(ByVal wi_sSrc As String) As String
         ' Base64 の文字列をバイト配列に変換
-        Dim plain As Byte() = Convert.FromBase64String(wi_sSrc)
+        Dim cipher As Byte() = Convert.FromBase64String(wi_sSrc)
 
         'TripleDESCryptoServiceProviderオブジェクトの作成
         Dim des As New TripleDESCryptoServiceProvider()
@@ -82,7 +82,7 @@ Public Class CEncry
         Dim cryptStream As New CryptoStream(ms, _
             des.CreateDecryptor(key, iv), CryptoStreamMode.Write)
         '書き込む
-        cryptStream.Write(plain, 0, plain.Length)
+        cryptStream.Write(cipher, 0, cipher.Length)
         '閉じる
         cryptStream.Close()
 
@@ -90,8 +90,8 @@ Public Class CEncry
         ms.Close()
 
         'デコードされたデータを取得する
-        Dim cipher As [Byte]() = ms.ToArray()
+        Dim plain As [Byte]() = ms.ToArray()
 
-        Return Encoding.Unicode.GetString(cipher)
+        Return Encoding.Unicode.GetString(plain)
     End Function
 End Class
